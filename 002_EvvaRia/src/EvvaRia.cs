@@ -2,8 +2,9 @@ using System;
 using System.Linq;
 using System.Windows.Forms;
 using System.Data;
-using PersonInfoEBS;
-using DbControlEBS;
+using static EvvaRia.PersonInfoEBS;
+using static EvvaRia.EvvaRia;
+using EvvaRia.DbControlEBS;
 
 namespace EvvaRia
 {
@@ -41,6 +42,7 @@ namespace EvvaRia
             long numero;
             return long.TryParse(valor, out numero) ? numero.ToString() : "NULL";
         }
+    }
 
     /// <summary>
     /// Punto de entrada principal para el cotrol de acceso a la aplicación.
@@ -1391,6 +1393,5 @@ public int RolId(int IdPermisos, string RolName)
                 return false;
             }
         }
-    }
     }
 }

@@ -375,8 +375,7 @@ namespace EvvaRia
         }
 
         /// <summary>
-        /// Returns the row at IndexDgWSelecc from Dt and closes; in table mode a filtered grid
-        /// index can differ from the same row's place in Dt.
+        /// Returns the row shown at IndexDgWSelecc in the grid and closes.
         /// </summary>
         void AplicarReg()
         {
@@ -386,12 +385,12 @@ namespace EvvaRia
                 Aplicar = true;
                 try
                 {
-                    RegistroSelecc = Dt.Rows[IndexDgWSelecc];
+                    RegistroSelecc = ((DataRowView)DATAGRID_Consulta.Rows[IndexDgWSelecc].DataBoundItem).Row;
                     try
                     {
                         // The RowId column is optional; without it RowIdSelecc keeps its earlier
                         // value.
-                        RowIdSelecc = Convert.ToInt32(Dt.Rows[IndexDgWSelecc]["RowId"]);
+                        RowIdSelecc = Convert.ToInt32(RegistroSelecc["RowId"]);
                     }
                     catch
                     {
