@@ -1,0 +1,63 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using System.Threading;
+using EvvaRia;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+static class Ayuda
+{
+    public static string Plantillas = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DataTemplate");
+
+    public static string CarpetaNueva()
+    {
+        string carpeta = Path.Combine(Path.GetTempPath(), "evvaria-" + Guid.NewGuid().ToString("N"));
+        Directory.CreateDirectory(carpeta);
+        return carpeta;
+    }
+
+    // A local HTTP server (python3 -m http.server) publishing the files of a folder.
+    public static Process ServidorHttp(string carpeta, out string url)
+    {
+        TcpListener libre = new TcpListener(IPAddress.Loopback, 0);
+        libre.Start();
+        int puerto = ((IPEndPoint)libre.LocalEndpoint).Port;
+        libre.Stop();
+        Process servidor = Process.Start(new ProcessStartInfo("python3", "-m http.server " + puerto + " --bind 127.0.0.1") { WorkingDirectory = carpeta, UseShellExecute = false, RedirectStandardError = true });
+        url = "http://127.0.0.1:" + puerto;
+        for (int i = 0; i < 100; i++)
+        {
+            try { new TcpClient("127.0.0.1", puerto).Close(); break; }
+            catch (SocketException) { Thread.Sleep(100); }
+        }
+        return servidor;
+    }
+
+    public static bool Espera(Func<bool> condicion, int segundos = 20)
+    {
+        for (int i = 0; i < segundos * 10 && !condicion(); i++)
+            Thread.Sleep(100);
+        return condicion();
+    }
+}
+
+// Started by the VersionEBS test as a separate process, since an update ends the program: it is the
+// program being updated and, with "actualiza|<app>", the updater it starts.
+static class Programa
+{
+    static void Main(string[] args)
+    {
+        if (args[0].StartsWith("actualiza|"))
+        {
+            File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "actualizador.txt"), args[0]);
+            return;
+        }
+        VersionEBS version = new VersionEBS();
+        version.VersionApp("1.0.0.0", "Prueba");
+        version.ActualizaSistema(args[0], "Prueba", "EvvaRia.Tests", false);
+    }
+}
