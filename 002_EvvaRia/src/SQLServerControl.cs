@@ -602,7 +602,7 @@ namespace EvvaRia
             DataTable dt = new DataTable();
             try
             {
-                dt = EjecutaQuery(Script).Tables[0];
+                if (EjecutaQuery(Script) == null) return false;
                 return true;
             }
             catch (Exception ex)
@@ -622,7 +622,7 @@ namespace EvvaRia
             try
             {
                 DataTable dt = new DataTable();
-                dt = EjecutaQuery("ALTER TABLE " + Tabla + " ADD " + CampoName + " " + TipoDato).Tables[0];
+                if (EjecutaQuery("ALTER TABLE " + Tabla + " ADD " + CampoName + " " + TipoDato) == null) return false;
                 return true;
             }
             catch (Exception ex)
@@ -647,7 +647,7 @@ namespace EvvaRia
                 cmd.CommandText = Sp;
                 foreach (SqlParameter par in SpParameters)
                 {
-                    cmd.Parameters.Add(par);
+                    cmd.Parameters.Add(((ICloneable)par).Clone());
                 }
                 cmd.CommandType = CommandType.StoredProcedure;
                 cmd.Connection = conn;
