@@ -23,12 +23,25 @@ static class Ayuda
     // A local HTTP server (python3 -m http.server) publishing the files of a folder.
     public static Process ServidorHttp(string carpeta, out string url)
     {
+        int puerto;
+        Process servidor = Arranca("python3", "-m http.server {0} --bind 127.0.0.1", carpeta, out puerto);
+        url = "http://127.0.0.1:" + puerto;
+        return servidor;
+    }
+
+    // The SQL Server stand-in, login sa/Clave123, with its databases in a new folder.
+    public static Process ServidorSql(out int puerto)
+    {
+        return Arranca("mono", "SqlServer.exe {0} sa Clave123 " + CarpetaNueva(), AppDomain.CurrentDomain.BaseDirectory, out puerto);
+    }
+
+    static Process Arranca(string programa, string argumentos, string carpeta, out int puerto)
+    {
         TcpListener libre = new TcpListener(IPAddress.Loopback, 0);
         libre.Start();
-        int puerto = ((IPEndPoint)libre.LocalEndpoint).Port;
+        puerto = ((IPEndPoint)libre.LocalEndpoint).Port;
         libre.Stop();
-        Process servidor = Process.Start(new ProcessStartInfo("python3", "-m http.server " + puerto + " --bind 127.0.0.1") { WorkingDirectory = carpeta, UseShellExecute = false, RedirectStandardError = true });
-        url = "http://127.0.0.1:" + puerto;
+        Process servidor = Process.Start(new ProcessStartInfo(programa, string.Format(argumentos, puerto)) { WorkingDirectory = carpeta, UseShellExecute = false, RedirectStandardError = true });
         for (int i = 0; i < 100; i++)
         {
             try { new TcpClient("127.0.0.1", puerto).Close(); break; }

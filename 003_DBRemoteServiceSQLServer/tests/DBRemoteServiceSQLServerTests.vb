@@ -1,0 +1,175 @@
+Imports System.Diagnostics
+Imports System.IO
+Imports EvvaRia
+Imports EvvaRia.DbControlEBS
+
+Public Class DBRemoteServiceSQLServerTests
+    Implements IDisposable
+
+    ReadOnly Servidor As Process
+    ReadOnly Direccion As String
+    ReadOnly Xml As String = Path.Combine(Salida, "DataTemplate", "USUARIOS.xml")
+    ReadOnly Tablas As New TablesSqlServerEBS
+
+    Sub New()
+        Dim Puerto As Integer
+        Servidor = ServidorSql(Puerto)
+        Direccion = "127.0.0.1," & Puerto
+        Directory.CreateDirectory(Path.Combine(Salida, "Data"))
+        Tablas.CargaScriptXml(Xml)
+        Corre("DBRemoteServiceSQLServer.Tests.exe", "cfg", Direccion, "sa", "Clave123")
+    End Sub
+
+    Sub Dispose() Implements IDisposable.Dispose
+        Servidor.Kill()
+    End Sub
+
+    Function Remoto(ByVal BaseDatos As String) As SQLServerControl
+        Return New SQLServerControl With {.CadenaConeccion = "Data Source=" & Direccion & ";Initial Catalog=" & BaseDatos & ";User Id=sa;Password=Clave123"}
+    End Function
+
+    ''' <summary>
+    ''' An Access file with the USUARIOS.xml tables and one USUARIO row for each name, RowIds from 1.
+    ''' </summary>
+    Function Local(ByVal ParamArray Nombres() As String) As String
+        Dim Ruta As String = Path.Combine(CarpetaNueva(), "local.ebsdb")
+        Dim Alta As New CreateTablesEBS("Tickets", "ana")
+        Dim TablasLocales As New TablesEBS
+        TablasLocales.CargaScriptXml(Xml)
+        Alta.CrearTablas(Ruta, TablasLocales)
+        For Each Nombre As String In Nombres
+            Dim Registro As New CreateTablesEBS.Registro(Tablas("USUARIO"))
+            Registro("USER_NAME") = Nombre
+            Registro("USER_PASSWORD") = "clave-" & Nombre
+            Alta.Insert(Registro, Ruta, "", "")
+        Next
+        Return Ruta
+    End Function
+
+    Function Filas(ByVal Ruta As String, ByVal Consulta As String) As DataRow()
+        Dim Ac As New AccessControl
+        Return Ac.Access_QueryExe(Ac.Access_Conexion(Ruta), Consulta).Select()
+    End Function
+
+    ''' <summary>
+    ''' A remote database with the USUARIOS.xml tables and one USUARIO row for each name.
+    ''' </summary>
+    Sub RemotaConRegistros(ByVal BaseDatos As String, ByVal ParamArray Nombres() As String)
+        Remoto("master").EjecutaQuery("CREATE DATABASE " & BaseDatos)
+        Dim Alta As New CreateTablesEBS("Core", "Admin")
+        Alta.CrearTablas(Remoto(BaseDatos).CadenaConeccion, Tablas)
+        For Each Nombre As String In Nombres
+            Dim Registro As New CreateTablesEBS.Registro(Tablas("USUARIO"))
+            Registro("USER_NAME") = Nombre
+            Alta.Insert(Remoto(BaseDatos).CadenaConeccion, Registro)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Interactivo_MuestraGuardaYPruebaLaConexionYCreaCoreDB()
+        Corre("DBRemoteServiceSQLServer.Tests.exe", "cfg", "127.0.0.1,1", "sa", "Clave123")
+        Dim Lineas() As String = Corre("DBRemoteServiceSQLServer.Tests.exe", "forma", Direccion, "sa", "Clave123").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.Equal({"127.0.0.1,1|sa|Clave123", "Desconectado Red", "Data Source=" & Direccion & ";User Id=sa;Password=Clave123", "Conectado GreenYellow"}, Lineas)
+
+        Dim Cfg As String = File.ReadAllText(Path.Combine(Salida, "DBRemoteServiceSQLServer.cfg"))
+        Assert.DoesNotContain("Clave123", Cfg)
+        Assert.DoesNotContain(Direccion, Cfg)
+        Lineas = Corre("DBRemoteServiceSQLServer.Tests.exe", "forma").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.Equal({Direccion & "|sa|Clave123", "Conectado GreenYellow"}, Lineas)
+
+        Dim CoreDB As SQLServerControl = Remoto("CoreDB")
+        Assert.Equal({"APP", "PERMISOS_EBS", "ROL_EBS", "USUARIO"}, CoreDB.ListaTablas().Select().Select(Function(r) CStr(r(0))).OrderBy(Function(t) t))
+        Assert.Equal(CreateTablesEBS.CamposSistema.Concat({"USER_NAME", "USER_PASSWORD", "EMAIL"}), CoreDB.ListaCampos("USUARIO").Select().Select(Function(r) CStr(r("COLUMN_NAME"))))
+    End Sub
+
+    <Fact>
+    Public Sub ProbarConexion_EscribeOKoBAD()
+        Dim Prueba As String = Path.Combine(Salida, "DBRemoteServiceSQLServer.test")
+        Corre("DBRemoteServiceSQLServer.exe", "PROBAR_CONEXION")
+        Assert.Equal("OK", File.ReadAllText(Prueba))
+        Corre("DBRemoteServiceSQLServer.Tests.exe", "cfg", Direccion, "sa", "otra")
+        Corre("DBRemoteServiceSQLServer.exe", "PROBAR_CONEXION")
+        Assert.Equal("BAD", File.ReadAllText(Prueba))
+    End Sub
+
+    <Fact>
+    Public Sub Inserta_CopiaElRegistroYMarcaElLocal()
+        Dim Ruta As String = Local("ana", "luis")
+        Corre("DBRemoteServiceSQLServer.exe", "INSERTA|" & Ruta & "|" & Xml & "|USUARIO|2|Sucursal1|Tickets|ana|0")
+
+        Dim Remota As DataRow = Remoto("Sucursal1").EjecutaQuery("SELECT * FROM USUARIO").Tables(0).Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"luis", "clave-luis", "ana", "Tickets"}, {Remota("USER_NAME"), Remota("USER_PASSWORD"), Remota("CreatedBy"), Remota("CreatedAppId")})
+        Dim Fila As DataRow = Filas(Ruta, "SELECT * FROM USUARIO WHERE RowId=2").Single()
+        Assert.Equal({CStr(Remota("RowId")), "1"}, {CStr(Fila("RemoteId")), CStr(Fila("EstatusSystem"))})
+        Assert.Equal({"0", "0"}, Filas(Ruta, "SELECT RemoteId, EstatusSystem FROM USUARIO WHERE RowId=1").Single().ItemArray.Select(Function(v) CStr(v)))
+    End Sub
+
+    <Fact>
+    Public Sub Update_LlevaLosValoresLocalesAlServidor()
+        RemotaConRegistros("Sucursal2", "otro", "ana")
+        Dim Ruta As String = Local("ana")
+        Filas(Ruta, "UPDATE USUARIO SET USER_PASSWORD='nueva', EMAIL='ana@correo.mx', EstatusSystem=2, RemoteId='2'")
+        Corre("DBRemoteServiceSQLServer.exe", "UPDATE|" & Ruta & "|" & Xml & "|USUARIO|1|Sucursal2|Tickets|luis|2")
+
+        Dim Remotas As DataTable = Remoto("Sucursal2").EjecutaQuery("SELECT USER_PASSWORD, EMAIL, LastUpdateBy FROM USUARIO ORDER BY RowId").Tables(0)
+        Assert.Equal({"nueva", "ana@correo.mx", "luis"}, Remotas.Rows(1).ItemArray)
+        Assert.True(IsDBNull(Remotas.Rows(0)("EMAIL")))
+        Assert.Equal(3, CInt(Filas(Ruta, "SELECT EstatusSystem FROM USUARIO").Single()(0)))
+    End Sub
+
+    <Fact>
+    Public Sub Sincroniza_EnviaTodoLoPendiente()
+        RemotaConRegistros("Sucursal3", "r1", "r2")
+        Dim Ruta As String = Local("nuevo", "especial", "cambio", "cambioEspecial", "enviado")
+        Filas(Ruta, "UPDATE USUARIO SET EstatusSystem=5 WHERE RowId=2")
+        Filas(Ruta, "UPDATE USUARIO SET EstatusSystem=2, RemoteId='1' WHERE RowId=3")
+        Filas(Ruta, "UPDATE USUARIO SET EstatusSystem=8, RemoteId='2' WHERE RowId=4")
+        Filas(Ruta, "UPDATE USUARIO SET EstatusSystem=1, RemoteId='7' WHERE RowId=5")
+        Corre("DBRemoteServiceSQLServer.exe", "SINCRONIZA|" & Ruta & "|" & Xml & "|USUARIO|0|Sucursal3|Tickets|ana|0")
+
+        Assert.Equal({"1", "6", "3", "9", "1"}, Filas(Ruta, "SELECT EstatusSystem FROM USUARIO ORDER BY RowId").Select(Function(r) CStr(r(0))))
+        Assert.Equal({"cambio", "cambioEspecial", "nuevo", "especial"}, Remoto("Sucursal3").EjecutaQuery("SELECT USER_NAME FROM USUARIO ORDER BY RowId").Tables(0).Select().Select(Function(r) CStr(r(0))))
+        Assert.Equal({"3", "4", "1", "2", "7"}, Filas(Ruta, "SELECT RemoteId FROM USUARIO ORDER BY RowId").Select(Function(r) CStr(r(0))))
+    End Sub
+
+    <Fact>
+    Public Sub SincronizaConsultas_GuardaLasTablasDelServidor()
+        RemotaConRegistros("Sucursal4", "ana", "luis")
+        Corre("DBRemoteServiceSQLServer.exe", "SINCRONIZA_CONSULTAS|" & Local() & "|" & Xml & "|USUARIO|0|Sucursal4|Tickets|ana|0")
+
+        Dim Vista As New DataSet
+        Vista.ReadXml(Path.Combine(Salida, "Data", "Sucursal4.view"))
+        Assert.Equal({"ana", "luis"}, Vista.Tables("USUARIO").Select().Select(Function(r) CStr(r("USER_NAME"))))
+    End Sub
+
+    <Fact>
+    Public Sub EjecutaScriptYQuery_CorrenArchivosEnElServidor()
+        Dim Script As String = Path.Combine(CarpetaNueva(), "script.sql")
+        File.WriteAllText(Script, "CREATE TABLE NOTA(TEXTO TEXT(20)); INSERT INTO NOTA VALUES('hola')")
+        Corre("DBRemoteServiceSQLServer.exe", "EJECUTA_SCRIPT||" & Script & "||0|Sucursal5|Tickets|ana|0")
+        Dim Consulta As String = Path.Combine(CarpetaNueva(), "consulta.sql")
+        File.WriteAllText(Consulta, "SELECT TEXTO FROM NOTA")
+        Corre("DBRemoteServiceSQLServer.exe", "EJECUTA_QUERY||" & Consulta & "||0|Sucursal5|Tickets|ana|0")
+
+        Dim Resultado As New DataSet
+        Resultado.ReadXml(Path.Combine(Salida, "Data", "Sucursal5.qry"))
+        Assert.Equal("hola", Resultado.Tables(0).Rows(0)("TEXTO"))
+    End Sub
+
+    <Fact>
+    Public Sub ComandoIncompleto_TerminaSinTrabajar()
+        Dim Ruta As String = Local("ana")
+        Corre("DBRemoteServiceSQLServer.exe", "INSERTA|" & Ruta & "|" & Xml & "|USUARIO|1|Sucursal6|Tickets|ana")
+        Assert.Equal({"master"}, Remoto("master").ListaBasesDatos(True).Select().Select(Function(r) CStr(r(0))))
+        Assert.Equal("0", CStr(Filas(Ruta, "SELECT EstatusSystem FROM USUARIO").Single()(0)))
+    End Sub
+
+    <Fact>
+    Public Sub ArchivoDeComandos_VERSIONTerminaLaInstancia()
+        Using Instancia As Process = Arranca("DBRemoteServiceSQLServer.exe")
+            Assert.False(Instancia.WaitForExit(3000))
+            File.WriteAllText(Path.Combine(Salida, "DBRemoteServiceSQLServer.command"), "VERSION")
+            Assert.True(Instancia.WaitForExit(20000))
+        End Using
+    End Sub
+End Class
