@@ -41,7 +41,7 @@ Public Class FORM_Espere
                 TEXTBOX_Detalles.Text = TEXTBOX_Detalles.Text & vbCrLf & "Actualizando sistema " & ActualizadorControl.AppId
                 System.Threading.Thread.Sleep(3000)
                 ActualizadorControl.Descomprimir(Windows.Forms.Application.StartupPath & "\ua" & ActualizadorControl.AppId.ToLower & ".zip", Windows.Forms.Application.StartupPath)
-                Shell(Windows.Forms.Application.StartupPath & "\" & ActualizadorControl.AppId & ".exe", AppWinStyle.NormalFocus)
+                Shell(IO.Path.Combine(Windows.Forms.Application.StartupPath, ActualizadorControl.AppId & ".exe"), AppWinStyle.NormalFocus)
             ElseIf Trim(ActualizadorControl.Comando) = "inicializa" Then
                 TEXTBOX_Detalles.Text = TEXTBOX_Detalles.Text & vbCrLf & "Inicializando sistema " & ActualizadorControl.AppId
                 If Not IO.File.Exists(Windows.Forms.Application.StartupPath & "\ua" & ActualizadorControl.AppId.ToLower & ".dlls") Then
@@ -53,12 +53,12 @@ Public Class FORM_Espere
                         End If
                         My.Computer.Network.DownloadFile(ActualizadorControl.HostVersion & "/ua" & ActualizadorControl.AppId.ToLower & ".dlls", Windows.Forms.Application.StartupPath & "\ua" & ActualizadorControl.AppId.ToLower & ".dlls")
                         ActualizadorControl.Descomprimir(Windows.Forms.Application.StartupPath & "\ua" & ActualizadorControl.AppId.ToLower & ".dlls", Windows.Forms.Application.StartupPath)
-                        Shell(Windows.Forms.Application.StartupPath & "\" & ActualizadorControl.AppId & ".exe", AppWinStyle.NormalFocus)
+                        Shell(IO.Path.Combine(Windows.Forms.Application.StartupPath, ActualizadorControl.AppId & ".exe"), AppWinStyle.NormalFocus)
                     Catch ex As Exception
                         MsgBox(ex.Message, MsgBoxStyle.Critical)
                     End Try
                 Else
-                    Shell(Windows.Forms.Application.StartupPath & "\" & ActualizadorControl.AppId & ".exe", AppWinStyle.NormalFocus)
+                    Shell(IO.Path.Combine(Windows.Forms.Application.StartupPath, ActualizadorControl.AppId & ".exe"), AppWinStyle.NormalFocus)
                 End If
             Else
                 FORM_Config.ShowDialog()
