@@ -40,7 +40,7 @@ Public Class FORM_Principal
                 ReDim AppsPictureRutaPngX(0)
                 ReDim AppsPictureRutaTxtTool(0)
                 AppsPicture(0) = AppName
-                AppsPictureRutaExe(0) = Application.StartupPath & "\" & AppName & ".exe"
+                AppsPictureRutaExe(0) = IO.Path.Combine(Application.StartupPath, AppName & ".exe")
                 AppsPictureRutaPng(0) = RutaAppPicutre
                 AppsPictureRutaPngX(0) = RutaAppPictureX
                 AppsPictureRutaTxtTool(0) = RutaAppPictureTool
@@ -55,7 +55,7 @@ Public Class FORM_Principal
                 ReDim Preserve AppsPictureRutaTxtTool(AppsPictureRutaTxtTool.Count)
                 ' Count is read after the resize, so Count - 1 is the slot just added.
                 AppsPicture(AppsPicture.Count - 1) = AppName
-                AppsPictureRutaExe(AppsPictureRutaExe.Count - 1) = Application.StartupPath & "\" & AppName & ".exe"
+                AppsPictureRutaExe(AppsPictureRutaExe.Count - 1) = IO.Path.Combine(Application.StartupPath, AppName & ".exe")
                 AppsPictureRutaPng(AppsPictureRutaPng.Count - 1) = RutaAppPicutre
                 AppsPictureRutaPngX(AppsPictureRutaPngX.Count - 1) = RutaAppPictureX
                 AppsPictureRutaTxtTool(AppsPictureRutaTxtTool.Count - 1) = RutaAppPictureTool
@@ -72,7 +72,7 @@ Public Class FORM_Principal
             ' "C:\Bar\Tool.png". An exe without that picture is never listed.
             If File.Exists(Mid(FilesExes(I), 1, Len(FilesExes(I)) - 4) & ".png") Then
                 NewAppName = Fc.FileName(FilesExes(I), False)
-                NewAppRutaBase = AppDirectory & "\" & NewAppName
+                NewAppRutaBase = IO.Path.Combine(AppDirectory, NewAppName)
                 ActuPictureApp(NewAppName, NewAppRutaBase & ".png", NewAppRutaBase & "_X.png", NewAppRutaBase & "Tool.txt")
             End If
         Next
