@@ -17,11 +17,55 @@ Public Class DBRemoteServiceSQLServerTests
         Direccion = "127.0.0.1," & Puerto
         Directory.CreateDirectory(Path.Combine(Salida, "Data"))
         Tablas.CargaScriptXml(Xml)
-        Corre("DBRemoteServiceSQLServer.Tests.exe", "cfg", Direccion, "sa", "Clave123")
+        EnProceso(Salida, NameOf(Guarda), Direccion, "sa", "Clave123")
     End Sub
 
     Sub Dispose() Implements IDisposable.Dispose
         Servidor.Kill()
+    End Sub
+
+    ''' <summary>Saves the connection settings as Guardar does.</summary>
+    Public Shared Sub Guarda(ByVal Ip As String, ByVal Usuario As String, ByVal Clave As String)
+        IpDBSQLServer = Ip
+        UsuarioDBSQLServer = Usuario
+        PasswordDBSQLServer = Clave
+        GuardaConfiguracionConexion()
+    End Sub
+
+    ''' <summary>
+    ''' Opens FORM_Principal as a start without a command line does and prints what it shows and the
+    ''' state its test of the connection reaches.
+    ''' </summary>
+    Public Shared Function Muestra() As FORM_Principal
+        Dim Forma As New FORM_Principal With {.Comando = ""}
+        Forma.Show()
+        Console.WriteLine(Forma.TEXTBOX_IPServer.Text & "|" & Forma.TEXTBOX_Usuario.Text & "|" & Forma.TEXTBOX_Password.Text)
+        Console.WriteLine(Estado(Forma))
+        Return Forma
+    End Function
+
+    ''' <summary>Then types a server, user and password, saves them with Guardar and tests them with Probar.</summary>
+    Public Shared Sub Teclea(ByVal Ip As String, ByVal Usuario As String, ByVal Clave As String)
+        Dim Forma As FORM_Principal = Muestra()
+        Forma.TEXTBOX_IPServer.Text = Ip
+        Forma.TEXTBOX_Usuario.Text = Usuario
+        Forma.TEXTBOX_Password.Text = Clave
+        Console.WriteLine(Forma.TEXTBOX_CadenaConexion.Text)
+        Forma.BOTON_Guardar.PerformClick()
+        Forma.BOTON_ProbarConexion.PerformClick()
+        Console.WriteLine(Estado(Forma))
+    End Sub
+
+    Shared Function Estado(ByVal Forma As FORM_Principal) As String
+        Do
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop While Forma.LABEL_ProbandoConexion.Text = "Probando..." OrElse Forma.TIMER_ValidandoCoreDB.Enabled
+        Return Forma.LABEL_ProbandoConexion.Text & " " & Forma.LABEL_ProbandoConexion.BackColor.Name
+    End Function
+
+    Shared Sub Comando(ByVal Linea As String)
+        Corre(Salida, "DBRemoteServiceSQLServer.exe", Linea)
     End Sub
 
     Function Remoto(ByVal BaseDatos As String) As SQLServerControl
@@ -67,14 +111,14 @@ Public Class DBRemoteServiceSQLServerTests
 
     <Fact>
     Public Sub Interactivo_MuestraGuardaYPruebaLaConexionYCreaCoreDB()
-        Corre("DBRemoteServiceSQLServer.Tests.exe", "cfg", "127.0.0.1,1", "sa", "Clave123")
-        Dim Lineas() As String = Corre("DBRemoteServiceSQLServer.Tests.exe", "forma", Direccion, "sa", "Clave123").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        EnProceso(Salida, NameOf(Guarda), "127.0.0.1,1", "sa", "Clave123")
+        Dim Lineas() As String = Corre(Salida, Prueba, NameOf(Teclea), Direccion, "sa", "Clave123").Value.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
         Assert.Equal({"127.0.0.1,1|sa|Clave123", "Desconectado Red", "Data Source=" & Direccion & ";User Id=sa;Password=Clave123", "Conectado GreenYellow"}, Lineas)
 
         Dim Cfg As String = File.ReadAllText(Path.Combine(Salida, "DBRemoteServiceSQLServer.cfg"))
         Assert.DoesNotContain("Clave123", Cfg)
         Assert.DoesNotContain(Direccion, Cfg)
-        Lineas = Corre("DBRemoteServiceSQLServer.Tests.exe", "forma").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        Lineas = Corre(Salida, Prueba, NameOf(Muestra)).Value.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
         Assert.Equal({Direccion & "|sa|Clave123", "Conectado GreenYellow"}, Lineas)
 
         Dim CoreDB As SQLServerControl = Remoto("CoreDB")
@@ -85,17 +129,17 @@ Public Class DBRemoteServiceSQLServerTests
     <Fact>
     Public Sub ProbarConexion_EscribeOKoBAD()
         Dim Prueba As String = Path.Combine(Salida, "DBRemoteServiceSQLServer.test")
-        Corre("DBRemoteServiceSQLServer.exe", "PROBAR_CONEXION")
+        Comando("PROBAR_CONEXION")
         Assert.Equal("OK", File.ReadAllText(Prueba))
-        Corre("DBRemoteServiceSQLServer.Tests.exe", "cfg", Direccion, "sa", "otra")
-        Corre("DBRemoteServiceSQLServer.exe", "PROBAR_CONEXION")
+        EnProceso(Salida, NameOf(Guarda), Direccion, "sa", "otra")
+        Comando("PROBAR_CONEXION")
         Assert.Equal("BAD", File.ReadAllText(Prueba))
     End Sub
 
     <Fact>
     Public Sub Inserta_CopiaElRegistroYMarcaElLocal()
         Dim Ruta As String = Local("ana", "luis")
-        Corre("DBRemoteServiceSQLServer.exe", "INSERTA|" & Ruta & "|" & Xml & "|USUARIO|2|Sucursal1|Tickets|ana|0")
+        Comando("INSERTA|" & Ruta & "|" & Xml & "|USUARIO|2|Sucursal1|Tickets|ana|0")
 
         Dim Remota As DataRow = Remoto("Sucursal1").EjecutaQuery("SELECT * FROM USUARIO").Tables(0).Rows.Cast(Of DataRow).Single()
         Assert.Equal({"luis", "clave-luis", "ana", "Tickets"}, {Remota("USER_NAME"), Remota("USER_PASSWORD"), Remota("CreatedBy"), Remota("CreatedAppId")})
@@ -109,7 +153,7 @@ Public Class DBRemoteServiceSQLServerTests
         RemotaConRegistros("Sucursal2", "otro", "ana")
         Dim Ruta As String = Local("ana")
         Filas(Ruta, "UPDATE USUARIO SET USER_PASSWORD='nueva', EMAIL='ana@correo.mx', EstatusSystem=2, RemoteId='2'")
-        Corre("DBRemoteServiceSQLServer.exe", "UPDATE|" & Ruta & "|" & Xml & "|USUARIO|1|Sucursal2|Tickets|luis|2")
+        Comando("UPDATE|" & Ruta & "|" & Xml & "|USUARIO|1|Sucursal2|Tickets|luis|2")
 
         Dim Remotas As DataTable = Remoto("Sucursal2").EjecutaQuery("SELECT USER_PASSWORD, EMAIL, LastUpdateBy FROM USUARIO ORDER BY RowId").Tables(0)
         Assert.Equal({"nueva", "ana@correo.mx", "luis"}, Remotas.Rows(1).ItemArray)
@@ -125,7 +169,7 @@ Public Class DBRemoteServiceSQLServerTests
         Filas(Ruta, "UPDATE USUARIO SET EstatusSystem=2, RemoteId='1' WHERE RowId=3")
         Filas(Ruta, "UPDATE USUARIO SET EstatusSystem=8, RemoteId='2' WHERE RowId=4")
         Filas(Ruta, "UPDATE USUARIO SET EstatusSystem=1, RemoteId='7' WHERE RowId=5")
-        Corre("DBRemoteServiceSQLServer.exe", "SINCRONIZA|" & Ruta & "|" & Xml & "|USUARIO|0|Sucursal3|Tickets|ana|0")
+        Comando("SINCRONIZA|" & Ruta & "|" & Xml & "|USUARIO|0|Sucursal3|Tickets|ana|0")
 
         Assert.Equal({"1", "6", "3", "9", "1"}, Filas(Ruta, "SELECT EstatusSystem FROM USUARIO ORDER BY RowId").Select(Function(r) CStr(r(0))))
         Assert.Equal({"cambio", "cambioEspecial", "nuevo", "especial"}, Remoto("Sucursal3").EjecutaQuery("SELECT USER_NAME FROM USUARIO ORDER BY RowId").Tables(0).Select().Select(Function(r) CStr(r(0))))
@@ -135,7 +179,7 @@ Public Class DBRemoteServiceSQLServerTests
     <Fact>
     Public Sub SincronizaConsultas_GuardaLasTablasDelServidor()
         RemotaConRegistros("Sucursal4", "ana", "luis")
-        Corre("DBRemoteServiceSQLServer.exe", "SINCRONIZA_CONSULTAS|" & Local() & "|" & Xml & "|USUARIO|0|Sucursal4|Tickets|ana|0")
+        Comando("SINCRONIZA_CONSULTAS|" & Local() & "|" & Xml & "|USUARIO|0|Sucursal4|Tickets|ana|0")
 
         Dim Vista As New DataSet
         Vista.ReadXml(Path.Combine(Salida, "Data", "Sucursal4.view"))
@@ -146,10 +190,10 @@ Public Class DBRemoteServiceSQLServerTests
     Public Sub EjecutaScriptYQuery_CorrenArchivosEnElServidor()
         Dim Script As String = Path.Combine(CarpetaNueva(), "script.sql")
         File.WriteAllText(Script, "CREATE TABLE NOTA(TEXTO TEXT(20)); INSERT INTO NOTA VALUES('hola')")
-        Corre("DBRemoteServiceSQLServer.exe", "EJECUTA_SCRIPT||" & Script & "||0|Sucursal5|Tickets|ana|0")
+        Comando("EJECUTA_SCRIPT||" & Script & "||0|Sucursal5|Tickets|ana|0")
         Dim Consulta As String = Path.Combine(CarpetaNueva(), "consulta.sql")
         File.WriteAllText(Consulta, "SELECT TEXTO FROM NOTA")
-        Corre("DBRemoteServiceSQLServer.exe", "EJECUTA_QUERY||" & Consulta & "||0|Sucursal5|Tickets|ana|0")
+        Comando("EJECUTA_QUERY||" & Consulta & "||0|Sucursal5|Tickets|ana|0")
 
         Dim Resultado As New DataSet
         Resultado.ReadXml(Path.Combine(Salida, "Data", "Sucursal5.qry"))
@@ -159,17 +203,23 @@ Public Class DBRemoteServiceSQLServerTests
     <Fact>
     Public Sub ComandoIncompleto_TerminaSinTrabajar()
         Dim Ruta As String = Local("ana")
-        Corre("DBRemoteServiceSQLServer.exe", "INSERTA|" & Ruta & "|" & Xml & "|USUARIO|1|Sucursal6|Tickets|ana")
+        Comando("INSERTA|" & Ruta & "|" & Xml & "|USUARIO|1|Sucursal6|Tickets|ana")
         Assert.Equal({"master"}, Remoto("master").ListaBasesDatos(True).Select().Select(Function(r) CStr(r(0))))
         Assert.Equal("0", CStr(Filas(Ruta, "SELECT EstatusSystem FROM USUARIO").Single()(0)))
     End Sub
 
     <Fact>
     Public Sub ArchivoDeComandos_VERSIONTerminaLaInstancia()
-        Using Instancia As Process = Arranca("DBRemoteServiceSQLServer.exe")
+        Using Instancia As Process = Arranca(Salida, "DBRemoteServiceSQLServer.exe")
             Assert.False(Instancia.WaitForExit(3000))
             File.WriteAllText(Path.Combine(Salida, "DBRemoteServiceSQLServer.command"), "VERSION")
             Assert.True(Instancia.WaitForExit(20000))
         End Using
     End Sub
 End Class
+
+Module Programa
+    Sub Main(ByVal Args As String())
+        Despacha(Args, GetType(DBRemoteServiceSQLServerTests))
+    End Sub
+End Module

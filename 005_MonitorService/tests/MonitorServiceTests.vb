@@ -1,39 +1,18 @@
-Imports System.Diagnostics
 Imports System.IO
 
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
+''' <summary>
+''' The scenarios run in a separate process: its startup folder, this output folder, is where the modules
+''' keep their files.
+''' </summary>
 Public Class MonitorServiceTests
-    Shared ReadOnly Salida As String = AppDomain.CurrentDomain.BaseDirectory
-
-    Shared Function Corre(ByVal Carpeta As String, ByVal Argumentos As String) As Process
-        Dim Proceso As Process = Process.Start(New ProcessStartInfo("mono", Argumentos) With {.WorkingDirectory = Carpeta, .UseShellExecute = False, .RedirectStandardOutput = True})
-        Proceso.StandardOutput.ReadToEnd()
-        Assert.True(Proceso.WaitForExit(60000))
-        Return Proceso
-    End Function
-
-    ''' <summary>
-    ''' Runs a scenario below in a separate process: its startup folder, this output folder, is where the
-    ''' modules keep their files.
-    ''' </summary>
-    Shared Sub EnProceso(ByVal Escenario As String)
-        Using Proceso As Process = Process.Start(New ProcessStartInfo("mono", Path.GetFileName(Reflection.Assembly.GetExecutingAssembly().Location) & " " & Escenario) With {.WorkingDirectory = Salida, .UseShellExecute = False, .RedirectStandardOutput = True})
-            Dim Salida As String = Proceso.StandardOutput.ReadToEnd()
-            Assert.True(Proceso.WaitForExit(60000))
-            Assert.True(Proceso.ExitCode = 0, Salida)
-        End Using
-    End Sub
-
     <Fact>
     Public Sub Inicio_RegistraElEstadoDeLaMaquina()
-        Dim Carpeta As String = Path.Combine(Path.GetTempPath(), "monitor-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Carpeta)
+        Dim Carpeta As String = CarpetaNueva()
         For Each Archivo As String In {"MonitorService.exe", "DotNetZip.dll"}
             File.Copy(Path.Combine(Salida, Archivo), Path.Combine(Carpeta, Archivo))
         Next
         Dim Hora As Integer = Now.Hour
-        Assert.Equal(0, Corre(Carpeta, "MonitorService.exe").ExitCode)
+        Assert.Equal(0, Corre(Carpeta, "MonitorService.exe").Key)
 
         Dim Registro As String = File.ReadAllText(Path.Combine(Carpeta, "MonitorService_Log", Now.ToString("yyMMdd"), "MonitorService_INFO" & Hora & ".log"))
         Assert.StartsWith("INFO: 01-01" & vbNewLine, Registro)
@@ -46,7 +25,7 @@ Public Class MonitorServiceTests
 
     <Fact>
     Public Sub Configuracion_SeRecreaSeConservaYSeEdita()
-        EnProceso(NameOf(Configuracion))
+        EnProceso(Salida, NameOf(Configuracion))
     End Sub
 
     Public Shared Sub Configuracion()
@@ -69,7 +48,7 @@ Public Class MonitorServiceTests
 
     <Fact>
     Public Sub Log_UnaSegundaEntradaEnLaMismaHoraSeAgrega()
-        EnProceso(NameOf(Bitacora))
+        EnProceso(Salida, NameOf(Bitacora))
     End Sub
 
     Public Shared Sub Bitacora()
@@ -108,7 +87,7 @@ Public Class MonitorServiceTests
 
     <Fact>
     Public Sub Archivos_SeEscribenLeenYRecortan()
-        Dim Ruta As String = Path.Combine(Path.GetTempPath(), "monitor-" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim Ruta As String = Path.Combine(CarpetaNueva(), "archivo.txt")
         Assert.Equal("", AbrirFileTxt(Ruta))
         Assert.True(CreaArchivo(Ruta, "uno  ", False))
         Assert.True(CreaArchivo(Ruta, "dos", True))
@@ -123,11 +102,6 @@ End Class
 
 Module Programa
     Sub Main(ByVal Args As String())
-        Try
-            GetType(MonitorServiceTests).GetMethod(Args(0)).Invoke(Nothing, Nothing)
-        Catch ex As Exception
-            Console.WriteLine(ex.InnerException)
-            Environment.Exit(1)
-        End Try
+        Despacha(Args, GetType(MonitorServiceTests))
     End Sub
 End Module

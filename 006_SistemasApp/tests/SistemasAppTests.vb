@@ -1,92 +1,42 @@
-Imports System.Diagnostics
 Imports System.IO
 Imports System.Reflection
 Imports EvvaRia
-
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
 ''' Each scenario runs in a separate process started in a folder prepared as the bar's: a copy of this
 ''' output folder (the bar, EvvaRia, its templates and this test program) with the tools beside them.
 ''' </summary>
 Public Class SistemasAppTests
-    Shared ReadOnly Salida As String = AppDomain.CurrentDomain.BaseDirectory
-    Shared ReadOnly Prueba As String = Path.GetFileName(Assembly.GetExecutingAssembly().Location)
-
-    Shared Sub Copia(ByVal Origen As String, ByVal Destino As String)
-        Directory.CreateDirectory(Destino)
-        For Each Archivo As String In Directory.GetFiles(Origen)
-            File.Copy(Archivo, Path.Combine(Destino, Path.GetFileName(Archivo)))
-        Next
-        For Each Carpeta As String In Directory.GetDirectories(Origen)
-            Copia(Carpeta, Path.Combine(Destino, Path.GetFileName(Carpeta)))
-        Next
-    End Sub
-
     ''' <summary>A tool: its picture, its greyed picture one pixel larger, its tooltip text and, if given, its exe.</summary>
-    Shared Sub Herramienta(ByVal Carpeta As String, ByVal Nombre As String, ByVal Lado As Integer, ByVal ConTexto As Boolean, ByVal ConExe As Boolean)
+    Shared Sub Herramienta(ByVal Carpeta As String, ByVal Nombre As String, ByVal Lado As Integer, ByVal ConExe As Boolean)
         For Each Imagen In {Nombre & ".png", Nombre & "_X.png"}
             Using Dibujo As New Bitmap(Lado, Lado)
                 Dibujo.Save(Path.Combine(Carpeta, Imagen), Imaging.ImageFormat.Png)
             End Using
             Lado += 1
         Next
-        If ConTexto Then File.WriteAllText(Path.Combine(Carpeta, Nombre & "Tool.txt"), "Ayuda de " & Nombre)
+        File.WriteAllText(Path.Combine(Carpeta, Nombre & "Tool.txt"), "Ayuda de " & Nombre)
         If ConExe Then File.Copy(Path.Combine(Carpeta, Prueba), Path.Combine(Carpeta, Nombre & ".exe"))
     End Sub
 
     Shared Function Barra() As String
-        Dim Carpeta As String = Path.Combine(Path.GetTempPath(), "barra-" & Guid.NewGuid().ToString("N"))
+        Dim Carpeta As String = CarpetaNueva()
         Copia(Salida, Carpeta)
-        Herramienta(Carpeta, "Tool", 3, True, True)
-        Herramienta(Carpeta, "Other", 6, True, True)
+        Herramienta(Carpeta, "Tool", 3, True)
+        Herramienta(Carpeta, "Other", 6, True)
         File.Copy(Path.Combine(Carpeta, Prueba), Path.Combine(Carpeta, "Third.exe"))
         Using Dibujo As New Bitmap(9, 9)
             Dibujo.Save(Path.Combine(Carpeta, "Third.png"), Imaging.ImageFormat.Png)
         End Using
-        Herramienta(Carpeta, "Ghost", 12, True, False)
+        Herramienta(Carpeta, "Ghost", 12, False)
         Return Carpeta
     End Function
-
-    Shared Sub EnProceso(ByVal Carpeta As String, ByVal Escenario As String)
-        Using Proceso As Process = Process.Start(New ProcessStartInfo("mono", Prueba & " " & Escenario) With {.WorkingDirectory = Carpeta, .UseShellExecute = False, .RedirectStandardOutput = True})
-            Dim Texto As String = Proceso.StandardOutput.ReadToEnd()
-            Assert.True(Proceso.WaitForExit(60000))
-            Assert.True(Proceso.ExitCode = 0, Texto)
-        End Using
-    End Sub
-
-    Shared Function Espera(ByVal Condicion As Func(Of Boolean)) As Boolean
-        For I As Integer = 1 To 100
-            If Condicion() Then Return True
-            Threading.Thread.Sleep(100)
-        Next
-        Return Condicion()
-    End Function
-
-    Shared Sub Clic(ByVal Control As Control)
-        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Control, {EventArgs.Empty})
-    End Sub
 
     Shared Function TextoAyuda(ByVal Control As Control) As String
         Dim Eventos As ComponentModel.EventHandlerList = CType(GetType(ComponentModel.Component).GetProperty("Events", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Control), ComponentModel.EventHandlerList)
         Dim Clave As Object = GetType(Control).GetField("MouseEnterEvent", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
         Return Eventos(Clave).GetInvocationList().Select(Function(d) d.Target).OfType(Of ToolTip)().Single().GetToolTip(Control)
     End Function
-
-    ''' <summary>Signs in with the login dialog as soon as it opens.</summary>
-    Shared Sub Responde(ByVal Usuario As String, ByVal Clave As String)
-        Dim Reloj As New Timer With {.Interval = 100}
-        AddHandler Reloj.Tick, Sub()
-                                   Dim Dialogo As FORM_Login = Application.OpenForms.OfType(Of FORM_Login)().FirstOrDefault()
-                                   If Dialogo Is Nothing Then Return
-                                   Reloj.Stop()
-                                   Dialogo.TEXTBOX_Usuario.Text = Usuario
-                                   Dialogo.TEXTBOX_Contraseña.Text = Clave
-                                   Dialogo.BOTON_IniciarSesion.PerformClick()
-                               End Sub
-        Reloj.Start()
-    End Sub
 
     Shared Function Abre() As FORM_Principal
         Dim Forma As New FORM_Principal
@@ -186,21 +136,8 @@ Public Class SistemasAppTests
     End Sub
 End Class
 
-''' <summary>
-''' Without arguments this program marks that it was started (as a tool, or as the bar started again);
-''' with a scenario's name it runs it.
-''' </summary>
 Module Programa
     Sub Main(ByVal Args As String())
-        If Args.Length = 0 Then
-            File.WriteAllText(Application.ExecutablePath & ".iniciado", "")
-            Return
-        End If
-        Try
-            GetType(SistemasAppTests).GetMethod(Args(0)).Invoke(Nothing, Nothing)
-        Catch ex As Exception
-            Console.WriteLine(ex.InnerException)
-            Environment.Exit(1)
-        End Try
+        Despacha(Args, GetType(SistemasAppTests))
     End Sub
 End Module
