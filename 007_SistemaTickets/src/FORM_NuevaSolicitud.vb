@@ -32,4 +32,8 @@ Public Class FORM_NuevaSolicitud
 
 
     End Sub
+
+    Private Sub BOTON_Salir_Click(sender As System.Object, e As System.EventArgs) Handles BOTON_Salir.Click
+        Me.Close()
+    End Sub
 End Class
