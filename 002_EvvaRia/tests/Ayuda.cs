@@ -1,5 +1,6 @@
 using System;
 using System.Diagnostics;
+using System.Linq;
 using System.IO;
 using System.Net;
 using System.Net.Sockets;
@@ -50,6 +51,14 @@ static class Ayuda
         return servidor;
     }
 
+    // Runs a scenario of this test program in a separate process, to its end.
+    public static Process EnProceso(params string[] escenarioYArgumentos)
+    {
+        Process programa = Process.Start(new ProcessStartInfo("mono", "EvvaRia.Tests.exe " + string.Join(" ", escenarioYArgumentos)) { WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory, UseShellExecute = false });
+        Assert.True(programa.WaitForExit(60000));
+        return programa;
+    }
+
     public static bool Espera(Func<bool> condicion, int segundos = 20)
     {
         for (int i = 0; i < segundos * 10 && !condicion(); i++)
@@ -58,19 +67,15 @@ static class Ayuda
     }
 }
 
-// Started by the VersionEBS test as a separate process, since an update ends the program: it is the
-// program being updated and, with "actualiza|<app>", the updater it starts.
+// Started by the tests as a separate process, whose startup folder is this output folder: with
+// "actualiza|<app>" it is the updater that VersionEBS starts, else it runs the scenario named.
 static class Programa
 {
     static void Main(string[] args)
     {
         if (args[0].StartsWith("actualiza|"))
-        {
             File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "actualizador.txt"), args[0]);
-            return;
-        }
-        VersionEBS version = new VersionEBS();
-        version.VersionApp("1.0.0.0", "Prueba");
-        version.ActualizaSistema(args[0], "Prueba", "EvvaRia.Tests", false);
+        else
+            typeof(UtilidadesTests).GetMethod(args[0]).Invoke(null, args.Skip(1).ToArray());
     }
 }

@@ -152,11 +152,7 @@ public class DatosTests
             Assert.Equal("Lucía", consulta.Dt.Rows.Cast<DataRow>().Single()["NOMBRE"]);
         }
 
-        FORM_ConsultaDatos exporta = new FORM_ConsultaDatos("Clientes", "clientes-prueba.xml", con, "SELECT NOMBRE FROM CLIENTE");
-        Assert.True(exporta.GeneraXml && exporta.Aplicar);
-        DataSet leido = new DataSet();
-        leido.ReadXml(Path.Combine(Application.StartupPath, "clientes-prueba.xml"));
-        File.Delete(Path.Combine(Application.StartupPath, "clientes-prueba.xml"));
-        Assert.Equal(3, leido.Tables[0].Rows.Count);
+        Assert.Equal(0, Ayuda.EnProceso(nameof(UtilidadesTests.ExportaXml), ruta).ExitCode);
     }
+
 }

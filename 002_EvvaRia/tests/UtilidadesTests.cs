@@ -1,4 +1,5 @@
 using System;
+using System.Data;
 using System.Diagnostics;
 using System.IO;
 using System.Text;
@@ -47,6 +48,12 @@ public class UtilidadesTests
     [Fact]
     public void LogEBS_EscribeSoloCuandoEstaActivo()
     {
+        Assert.Equal(0, Ayuda.EnProceso(nameof(Bitacora)).ExitCode);
+    }
+
+    // The log is written under the startup folder.
+    public static void Bitacora()
+    {
         string nombre = "Bitacora" + Guid.NewGuid().ToString("N");
         string carpeta = Path.Combine(Application.StartupPath, nombre + "_Log");
         LogEBS log = new LogEBS { NombreFileLog = nombre };
@@ -56,11 +63,9 @@ public class UtilidadesTests
         log.LogEnable = true;
         Assert.True(log.Log("primera", "ERROR"));
         Assert.True(log.Log("segunda", "ERROR"));
-        string archivo = Path.Combine(carpeta, DateTime.Today.ToString("yyMMdd"), nombre + "_ERROR" + DateTime.Now.Hour + ".log");
-        string[] lineas = File.ReadAllLines(archivo);
+        string[] lineas = File.ReadAllLines(Path.Combine(carpeta, DateTime.Today.ToString("yyMMdd"), nombre + "_ERROR" + DateTime.Now.Hour + ".log"));
         Assert.Equal(2, lineas.Length);
         Assert.StartsWith("ERROR: segunda ; ", lineas[1]);
-        Directory.Delete(carpeta, true);
     }
 
     [Fact]
@@ -87,8 +92,7 @@ public class UtilidadesTests
                 Assert.False(File.Exists(paquete));
 
                 File.WriteAllText(Path.Combine(publicado, "version.txt"), "1.0.1");
-                Process programa = Process.Start(new ProcessStartInfo("mono", "EvvaRia.Tests.exe " + url) { WorkingDirectory = salida, UseShellExecute = false });
-                Assert.True(programa.WaitForExit(30000));
+                Ayuda.EnProceso(nameof(Actualiza), url);
                 Assert.Equal("paquete", File.ReadAllText(paquete));
                 Assert.True(Ayuda.Espera(() => File.Exists(actualizador)));
                 Assert.True(Ayuda.Espera(() => File.ReadAllText(actualizador) == "actualiza|Prueba"));
@@ -98,5 +102,23 @@ public class UtilidadesTests
                 servidor.Kill();
             }
         }
+    }
+
+    // The program being updated, as an update ends it.
+    public static void Actualiza(string url)
+    {
+        VersionEBS version = new VersionEBS();
+        version.VersionApp("1.0.0.0", "Prueba");
+        version.ActualizaSistema(url, "Prueba", "EvvaRia.Tests", false);
+    }
+
+    // The XML export is written to the startup folder.
+    public static void ExportaXml(string ruta)
+    {
+        FORM_ConsultaDatos exporta = new FORM_ConsultaDatos("Clientes", "clientes.xml", new AccessControl().Access_Conexion(ruta), "SELECT NOMBRE FROM CLIENTE");
+        Assert.True(exporta.GeneraXml && exporta.Aplicar);
+        DataSet leido = new DataSet();
+        leido.ReadXml(Path.Combine(Application.StartupPath, "clientes.xml"));
+        Assert.Equal(3, leido.Tables[0].Rows.Count);
     }
 }
