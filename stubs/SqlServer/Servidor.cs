@@ -237,16 +237,20 @@ class Sesion
             Bd.Open();
             new SqliteCommand(@"CREATE TABLE IF NOT EXISTS __procs(name TEXT PRIMARY KEY COLLATE NOCASE, body TEXT);
                 CREATE TEMP TABLE sysdatabases(name TEXT);
-                CREATE TEMP TABLE server_principals(name TEXT, type_desc TEXT, is_disabled INT, default_database_name TEXT);
-                INSERT INTO server_principals VALUES(@usuario, 'SQL_LOGIN', 0, 'master');
+                CREATE TEMP TABLE server_principals(name TEXT, type_desc TEXT, is_disabled INT, default_database_name TEXT, base_actual TEXT);
                 CREATE TEMP VIEW sysobjects AS SELECT name, 'U' AS type FROM main.sqlite_master WHERE type='table' AND name NOT LIKE 'sqlite_%' AND name<>'__procs'
                     UNION ALL SELECT name, 'V' FROM main.sqlite_master WHERE type='view' UNION ALL SELECT name, 'P' FROM main.__procs;
-                CREATE TEMP VIEW INFORMATION_SCHEMA_COLUMNS AS SELECT @base AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, m.name AS TABLE_NAME, p.name AS COLUMN_NAME,
+                CREATE TEMP VIEW INFORMATION_SCHEMA_COLUMNS AS SELECT (SELECT base_actual FROM server_principals) AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, m.name AS TABLE_NAME, p.name AS COLUMN_NAME,
                     p.cid + 1 AS ORDINAL_POSITION, p.dflt_value AS COLUMN_DEFAULT, CASE p.""notnull"" WHEN 0 THEN 'YES' ELSE 'NO' END AS IS_NULLABLE,
                     lower(p.type) AS DATA_TYPE, NULL AS CHARACTER_MAXIMUM_LENGTH, NULL AS CHARACTER_OCTET_LENGTH, NULL AS NUMERIC_PRECISION,
                     NULL AS NUMERIC_PRECISION_RADIX, NULL AS NUMERIC_SCALE, NULL AS DATETIME_PRECISION, NULL AS CHARACTER_SET_CATALOG,
                     NULL AS CHARACTER_SET_SCHEMA, NULL AS CHARACTER_SET_NAME, NULL AS COLLATION_CATALOG
-                    FROM main.sqlite_master m JOIN pragma_table_info(m.name) p WHERE m.type='table' AND m.name<>'__procs'".Replace("@usuario", "'" + UsuarioSesion.Replace("'", "''") + "'").Replace("@base", "'" + BaseActual.Replace("'", "''") + "'"), Bd).ExecuteNonQuery();
+                    FROM main.sqlite_master m JOIN pragma_table_info(m.name) p WHERE m.type='table' AND m.name<>'__procs'", Bd).ExecuteNonQuery();
+            // The session's login, the only row, also keeps the database it is using.
+            SqliteCommand sesion = new SqliteCommand("INSERT INTO server_principals VALUES(@usuario, 'SQL_LOGIN', 0, 'master', @base)", Bd);
+            sesion.Parameters.AddWithValue("@usuario", UsuarioSesion);
+            sesion.Parameters.AddWithValue("@base", BaseActual);
+            sesion.ExecuteNonQuery();
             EnvChange(1, Encoding.Unicode.GetBytes(BaseActual), Encoding.Unicode.GetBytes("master"), true);
             EnvChange(7, Collation, new byte[0], false);
             byte[] programa = Encoding.Unicode.GetBytes("Microsoft SQL Server");
@@ -533,7 +537,7 @@ class Sesion
         s = Regex.Replace(s, @"(\w+|\[[^\]]+\])\.dbo\.", m2 => Califica(m2.Groups[1].Value.Trim('[', ']')));
         s = Regex.Replace(s, @"\bsys\.server_principals\b", "server_principals", RegexOptions.IgnoreCase);
         s = Regex.Replace(s, @"\bINFORMATION_SCHEMA\.COLUMNS\b", "INFORMATION_SCHEMA_COLUMNS", RegexOptions.IgnoreCase);
-        s = Regex.Replace(s, @"\bSUSER_SNAME\s*\(\s*\)", "'" + UsuarioSesion.Replace("'", "''") + "'", RegexOptions.IgnoreCase);
+        s = Regex.Replace(s, @"\bSUSER_SNAME\s*\(\s*\)", "(SELECT name FROM server_principals)", RegexOptions.IgnoreCase);
         return Regex.Replace(s, @"\s\w+\s+IDENTITY\s*\(\s*\d+\s*,\s*\d+\s*\)", " INTEGER", RegexOptions.IgnoreCase);
     }
 
