@@ -98,12 +98,10 @@ class Sesion
                 Envia();
             }
         }
-        catch (Exception ex) when (!(ex is IOException))
+        catch (Exception ex)
         {
-            Console.WriteLine(ex);
-        }
-        catch (IOException)
-        {
+            if (!(ex is IOException))
+                Console.WriteLine(ex);
         }
         finally
         {
