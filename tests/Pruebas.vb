@@ -55,15 +55,16 @@ Module Pruebas
 
     ''' <summary>
     ''' Main of the test programs: with no arguments it marks that it was started (as a program's tool or
-    ''' when a program starts itself again); else it runs the scenario named, a shared method of the type.
+    ''' when a program starts itself again); else it runs the scenario named, a public shared method of a
+    ''' test class, with the arguments that follow.
     ''' </summary>
-    Sub Despacha(ByVal Args As String(), ByVal Tipo As Type)
+    Sub Main(ByVal Args As String())
         If Args.Length = 0 Then
             File.WriteAllText(Windows.Forms.Application.ExecutablePath & ".iniciado", "")
             Return
         End If
         Try
-            Tipo.GetMethod(Args(0)).Invoke(Nothing, Args.Skip(1).ToArray())
+            Assembly.GetExecutingAssembly().GetTypes().Select(Function(t) t.GetMethod(Args(0))).First(Function(m) m IsNot Nothing).Invoke(Nothing, Args.Skip(1).ToArray())
         Catch ex As TargetInvocationException
             Console.WriteLine(ex.InnerException)
             Environment.Exit(1)

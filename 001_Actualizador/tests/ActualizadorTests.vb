@@ -44,7 +44,7 @@ Public Class ActualizadorTests
     ''' </summary>
     Public Shared Sub Configura(ByVal HostTest As String, ByVal HostVersion As String, ByVal HostIonicDll As String)
         AlAbrir(Of FORM_Config)(Sub(Config)
-                                    Console.WriteLine(Config.TEXTBOX_HostTest.Text & "|" & Config.TEXTBOX_HostVersion.Text & "|" & Config.TEXTBOX_HostIonicDll.Text)
+                                    Muestra(Config)
                                     Config.TEXTBOX_HostTest.Text = HostTest
                                     Config.TEXTBOX_HostVersion.Text = HostVersion
                                     Config.TEXTBOX_HostIonicDll.Text = HostIonicDll
@@ -53,9 +53,13 @@ Public Class ActualizadorTests
         Application.Run(New FORM_Espere)
     End Sub
 
+    Shared Sub Muestra(ByVal Config As FORM_Config)
+        Console.WriteLine(Config.TEXTBOX_HostTest.Text & "|" & Config.TEXTBOX_HostVersion.Text & "|" & Config.TEXTBOX_HostIonicDll.Text)
+    End Sub
+
     Public Shared Sub Cancela()
         AlAbrir(Of FORM_Config)(Sub(Config)
-                                    Console.WriteLine(Config.TEXTBOX_HostTest.Text & "|" & Config.TEXTBOX_HostVersion.Text & "|" & Config.TEXTBOX_HostIonicDll.Text)
+                                    Muestra(Config)
                                     Config.BOTON_Cancelar.PerformClick()
                                 End Sub)
         Application.Run(New FORM_Espere)
@@ -105,9 +109,3 @@ Public Class ActualizadorTests
         End Using
     End Sub
 End Class
-
-Module Programa
-    Sub Main(ByVal Args As String())
-        Despacha(Args, GetType(ActualizadorTests))
-    End Sub
-End Module

@@ -217,9 +217,3 @@ Public Class DBRemoteServiceSQLServerTests
         End Using
     End Sub
 End Class
-
-Module Programa
-    Sub Main(ByVal Args As String())
-        Despacha(Args, GetType(DBRemoteServiceSQLServerTests))
-    End Sub
-End Module

@@ -99,9 +99,3 @@ Public Class MonitorServiceTests
         Assert.Equal(" x" & vbLf, RecortaTXT(" x" & vbLf & vbLf, False))
     End Sub
 End Class
-
-Module Programa
-    Sub Main(ByVal Args As String())
-        Despacha(Args, GetType(MonitorServiceTests))
-    End Sub
-End Module

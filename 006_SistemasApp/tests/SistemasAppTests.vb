@@ -135,9 +135,3 @@ Public Class SistemasAppTests
         Forma.Close()
     End Sub
 End Class
-
-Module Programa
-    Sub Main(ByVal Args As String())
-        Despacha(Args, GetType(SistemasAppTests))
-    End Sub
-End Module

@@ -127,9 +127,3 @@ Public Class SistemaTicketsTests
         Abre().BOTON_Sincronizar.PerformClick()
     End Sub
 End Class
-
-Module Programa
-    Sub Main(ByVal Args As String())
-        Despacha(Args, GetType(SistemaTicketsTests))
-    End Sub
-End Module
