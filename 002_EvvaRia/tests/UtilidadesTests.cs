@@ -83,10 +83,12 @@ public class UtilidadesTests
         {
             try
             {
+                // The version this program reports when built, as the programs hand on Application.ProductVersion.
+                string reportada = FileVersionInfo.GetVersionInfo(typeof(UtilidadesTests).Assembly.Location).ProductVersion;
                 VersionEBS version = new VersionEBS();
-                version.VersionApp("1.0.0.0", "Prueba");
+                version.VersionApp(reportada, "Prueba");
                 Assert.False(version.ActualizaSistema(url, "Prueba", "EvvaRia.Tests", false));
-                File.WriteAllText(Path.Combine(publicado, "version.txt"), "1.0.0.0\n");
+                File.WriteAllText(Path.Combine(publicado, "version.txt"), reportada + "\n");
                 Assert.False(version.ActualizaSistema(url, "Prueba", "EvvaRia.Tests", false));
                 Assert.False(version.ActualizaSistema("http://127.0.0.1:1", "Prueba", "EvvaRia.Tests", false));
                 Assert.False(File.Exists(paquete));
@@ -108,7 +110,7 @@ public class UtilidadesTests
     public static void Actualiza(string url)
     {
         VersionEBS version = new VersionEBS();
-        version.VersionApp("1.0.0.0", "Prueba");
+        version.VersionApp(Application.ProductVersion, "Prueba");
         version.ActualizaSistema(url, "Prueba", "EvvaRia.Tests", false);
     }
 
