@@ -128,7 +128,7 @@ namespace EvvaRia
                 DataSetControl dSc = new DataSetControl();
                 DataTable dTPermiso = dSc.SelectWhere(this.DtPermisos.Copy(), "Id='" + SqlTexto(iD) + "' and AppId='" + SqlTexto(appId) + "' and App_Name='" + SqlTexto(appName) + "' and Modulo='" + SqlTexto(modulo) + "' and Seccion='" + SqlTexto(seccion) + "' and Objeto='" + SqlTexto(objeto) + "' and Propiedad='" + SqlTexto(propiedad) + "' and Evento='" + SqlTexto(evento) + "' and Accion='" + SqlTexto(accion) + "'");
 
-                return dTPermiso.Rows.Count > 0;
+                return dTPermiso != null && dTPermiso.Rows.Count > 0;
 
             }
         }
@@ -1004,7 +1004,7 @@ public int RolId(int IdPermisos, string RolName)
                         NuevaCredencial(PersonCredencials[i].NombreCredencial, PersonCredencials[i].Clave, Id);
                 }
                 Log("Agregar nombres");
-                persona.Nombre = this.Nombres;
+                persona.Nombre = ConsultaNombres(Id);
                 persona.Credencial = PersonCredencials;
 
                 AgregaPersona(persona);

@@ -44,6 +44,15 @@ public class UsuariosPersonasTests
     }
 
     [Fact]
+    public void PermisosEBS_ConsultaSoloLosPermisosAgregados()
+    {
+        AccesoEBS.PermisosEBS permisos = new AccesoEBS.PermisosEBS();
+        permisos.AgregarPermiso("1", "Core", "Core", "Ventas", "Caja", "BOTON_Cobrar", "Enabled", "Click", "Permitir");
+        Assert.True(permisos.ConsultaPermiso("1", "Core", "Core", "Ventas", "Caja", "BOTON_Cobrar", "Enabled", "Click", "Permitir"));
+        Assert.False(permisos.ConsultaPermiso("1", "Core", "Core", "Ventas", "Caja", "BOTON_Cobrar", "Enabled", "Click", "Negar"));
+    }
+
+    [Fact]
     public void FORM_Login_IniciarSesionEntregaElUsuario()
     {
         using (FORM_Login login = new FORM_Login("Core", Ayuda.CarpetaNueva(), Ayuda.Plantillas))
@@ -79,5 +88,8 @@ public class UsuariosPersonasTests
         Assert.Equal("CLIENTE", persona.GrupoPersona.TipoGrupo.TipoGrupo);
         Assert.Equal("FISICA", persona.GrupoPersona.TipoPersona.TipoPersona);
         Assert.Null(personas.ConsultaPersona("999"));
+
+        Assert.True(personas.NuevaPersona("Ana López", grupo, new[] { personas.GeneraNombre("PILA", "Ana", null) }, null));
+        Assert.Equal(new[] { "Ana" }, personas.Persons.Last().Nombre.Select(n => n.Nombre));
     }
 }
