@@ -34,7 +34,7 @@ namespace EvvaRia
         public int RowIdSelecc = -1;
         /// <summary>
         /// Grid row index of the current pick, or -1 when none; AplicarReg refuses to close while
-        /// it is -1.
+        /// it names no row shown.
         /// </summary>
         public int IndexDgWSelecc = -1;
         /// <summary>
@@ -375,11 +375,12 @@ namespace EvvaRia
         }
 
         /// <summary>
-        /// Returns the row shown at IndexDgWSelecc in the grid and closes.
+        /// Returns the row shown at IndexDgWSelecc in the grid and closes; with no such row shown
+        /// it asks for one.
         /// </summary>
         void AplicarReg()
         {
-            if (IndexDgWSelecc > -1)
+            if (IndexDgWSelecc > -1 && IndexDgWSelecc < DATAGRID_Consulta.Rows.Count)
             {
                 Salir = false;
                 Aplicar = true;

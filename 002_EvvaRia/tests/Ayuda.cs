@@ -4,6 +4,7 @@ using System.Linq;
 using System.IO;
 using System.Net;
 using System.Net.Sockets;
+using System.Reflection;
 using System.Threading;
 using EvvaRia;
 using Xunit;
@@ -57,6 +58,26 @@ static class Ayuda
         Process programa = Process.Start(new ProcessStartInfo("mono", "EvvaRia.Tests.exe " + string.Join(" ", escenarioYArgumentos)) { WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory, UseShellExecute = false });
         Assert.True(programa.WaitForExit(60000));
         return programa;
+    }
+
+    // The text of the message box that an action shows, closed as it opens.
+    public static string Mensaje(Action accion)
+    {
+        string texto = null;
+        System.Windows.Forms.Timer reloj = new System.Windows.Forms.Timer { Interval = 100 };
+        reloj.Tick += (s, e) =>
+        {
+            System.Windows.Forms.Form caja = System.Windows.Forms.Application.OpenForms.Cast<System.Windows.Forms.Form>().FirstOrDefault(f => f.GetType().Name == "MessageBoxForm");
+            if (caja == null)
+                return;
+            reloj.Stop();
+            texto = (string)caja.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(caja);
+            caja.Close();
+        };
+        reloj.Start();
+        accion();
+        reloj.Dispose();
+        return texto;
     }
 
     public static bool Espera(Func<bool> condicion, int segundos = 20)

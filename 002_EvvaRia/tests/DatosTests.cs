@@ -125,6 +125,12 @@ public class DatosTests
             consulta.TEXTBOX_TextBus.Text = "Lu";
             Assert.Equal(2, consulta.DATAGRID_Consulta.Rows.Count);
 
+            // A search that shows no row leaves nothing to apply.
+            consulta.TEXTBOX_TextBus.Text = "zz";
+            Assert.Equal("Debe tener un registro seleccionado", Ayuda.Mensaje(consulta.BOTON_Aplicar.PerformClick));
+            Assert.False(consulta.Aplicar);
+
+            consulta.TEXTBOX_TextBus.Text = "Lu";
             consulta.DATAGRID_Consulta.CurrentCell = consulta.DATAGRID_Consulta.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells["NOMBRE"].Value == "Lucía").Cells["NOMBRE"];
             consulta.BOTON_Aplicar.PerformClick();
 
