@@ -348,6 +348,7 @@ Public Class FORM_Principal
     Private Sub TIMER_Conectando_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TIMER_Conectando.Tick
         TIMER_Conectando.Enabled = False
 
+        DtDBs = Nothing
         Try
             VerificarDatos()
         Catch ex As Exception
@@ -360,8 +361,7 @@ Public Class FORM_Principal
     Private Sub TIMER_ValidandoConexion_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TIMER_ValidandoConexion.Tick
         TIMER_ValidandoConexion.Enabled = False
 
-        ' PruebaConexion is recomputed from DtDBs, so a value left from an earlier success still
-        ' counts as connected.
+        ' PruebaConexion is recomputed from the DtDBs of this test, which Conectando cleared first.
         If Not DtDBs Is Nothing Then
             PruebaConexion = True
         Else

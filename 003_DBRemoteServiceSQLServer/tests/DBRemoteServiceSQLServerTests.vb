@@ -44,7 +44,10 @@ Public Class DBRemoteServiceSQLServerTests
         Return Forma
     End Function
 
-    ''' <summary>Then types a server, user and password, saves them with Guardar and tests them with Probar.</summary>
+    ''' <summary>
+    ''' Then types a server, user and password, saves them with Guardar and tests them with Probar; then
+    ''' tests a wrong password, and the right one again.
+    ''' </summary>
     Public Shared Sub Teclea(ByVal Ip As String, ByVal Usuario As String, ByVal Clave As String)
         Dim Forma As FORM_Principal = Muestra()
         Forma.TEXTBOX_IPServer.Text = Ip
@@ -52,8 +55,11 @@ Public Class DBRemoteServiceSQLServerTests
         Forma.TEXTBOX_Password.Text = Clave
         Console.WriteLine(Forma.TEXTBOX_CadenaConexion.Text)
         Forma.BOTON_Guardar.PerformClick()
-        Forma.BOTON_ProbarConexion.PerformClick()
-        Console.WriteLine(Estado(Forma))
+        For Each Probada As String In {Clave, "otra", Clave}
+            Forma.TEXTBOX_Password.Text = Probada
+            Forma.BOTON_ProbarConexion.PerformClick()
+            Console.WriteLine(Estado(Forma))
+        Next
     End Sub
 
     Shared Function Estado(ByVal Forma As FORM_Principal) As String
@@ -113,7 +119,7 @@ Public Class DBRemoteServiceSQLServerTests
     Public Sub Interactivo_MuestraGuardaYPruebaLaConexionYCreaCoreDB()
         EnProceso(Salida, NameOf(Guarda), "127.0.0.1,1", "sa", "Clave123")
         Dim Lineas() As String = Corre(Salida, Prueba, NameOf(Teclea), Direccion, "sa", "Clave123").Value.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
-        Assert.Equal({"127.0.0.1,1|sa|Clave123", "Desconectado Red", "Data Source=" & Direccion & ";User Id=sa;Password=Clave123", "Conectado GreenYellow"}, Lineas)
+        Assert.Equal({"127.0.0.1,1|sa|Clave123", "Desconectado Red", "Data Source=" & Direccion & ";User Id=sa;Password=Clave123", "Conectado GreenYellow", "Desconectado Red", "Conectado GreenYellow"}, Lineas)
 
         Dim Cfg As String = File.ReadAllText(Path.Combine(Salida, "DBRemoteServiceSQLServer.cfg"))
         Assert.DoesNotContain("Clave123", Cfg)
