@@ -52,9 +52,6 @@ namespace FTPControl
         //Authenticate current ServerName, UserName and Password
         public bool Auth()
         {
-            // Both overloads build their request through GetRequest, which reads the userName and
-            // password fields, so the arguments of the two-argument overload never reach the
-            // server.
             return Auth(userName, password);
         }
 
@@ -67,6 +64,7 @@ namespace FTPControl
             {
                 //Set request to do simple ftp listing
                 FtpWebRequest request = GetRequest("NLST", serverName);
+                request.Credentials = new NetworkCredential(UserName, Password);
 
                 //Set response and response stream
                 FtpWebResponse response = (FtpWebResponse)request.GetResponse();

@@ -47,10 +47,16 @@ public class FtpHandlerTests : IDisposable
     [Fact]
     public void Auth_AceptaSoloLasCredencialesBuenas()
     {
-        Assert.True(new FtpHandler(Direccion, "ftpuser", "ftpclave").Auth());
+        FtpHandler buena = new FtpHandler(Direccion, "ftpuser", "ftpclave");
+        Assert.True(buena.Auth());
         FtpHandler mala = new FtpHandler(Direccion, "ftpuser", "otra");
         Assert.False(mala.Auth());
         Assert.NotNull(mala.ErrorMessage);
+
+        // The two-argument overload checks the credentials it is given, not the handler's.
+        Assert.False(buena.Auth("ftpuser", "otra"));
+        Assert.NotNull(buena.ErrorMessage);
+        Assert.True(mala.Auth("ftpuser", "ftpclave"));
     }
 
     [Fact]
