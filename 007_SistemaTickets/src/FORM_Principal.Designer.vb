@@ -84,7 +84,7 @@ Partial Class FORM_Principal
         DataGridViewCellStyle2.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
         DataGridViewCellStyle2.BackColor = System.Drawing.SystemColors.Window
         DataGridViewCellStyle2.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        DataGridViewCellStyle2.ForeColor = System.Drawing.SystemColors.ActiveCaptionText
+        DataGridViewCellStyle2.ForeColor = System.Drawing.SystemColors.WindowText
         DataGridViewCellStyle2.SelectionBackColor = System.Drawing.SystemColors.Highlight
         DataGridViewCellStyle2.SelectionForeColor = System.Drawing.SystemColors.HighlightText
         DataGridViewCellStyle2.WrapMode = System.Windows.Forms.DataGridViewTriState.[False]
@@ -164,12 +164,10 @@ Partial Class FORM_Principal
         '
         'TIMER_Refresh
         '
-        Me.TIMER_Refresh.Enabled = True
         Me.TIMER_Refresh.Interval = 30000
         '
         'TIMER_Sincronizar
         '
-        Me.TIMER_Sincronizar.Enabled = True
         Me.TIMER_Sincronizar.Interval = 300000
         '
         'FORM_Principal

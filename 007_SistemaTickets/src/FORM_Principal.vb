@@ -30,6 +30,14 @@ Public Class FORM_Principal
 
         DATAGRID_Solicitudes.DataSource = ConsultaTickets
 
+        TIMER_Refresh.Start()
+        TIMER_Sincronizar.Start()
+
+    End Sub
+
+    Private Sub DATAGRID_Solicitudes_DataBindingComplete(sender As System.Object, e As System.Windows.Forms.DataGridViewBindingCompleteEventArgs) Handles DATAGRID_Solicitudes.DataBindingComplete
+
+        ' Each reload binds a new table and the grid makes its columns again.
         Try
             ' Column names must match those in ConsultaTickets; if one is missing, the empty Catch
             ' skips the remaining column settings without notice.
@@ -50,7 +58,7 @@ Public Class FORM_Principal
     Private Sub BOTON_Nueva_Click(sender As System.Object, e As System.EventArgs) Handles BOTON_Nueva.Click
 
         Dim FormNuevo As New FORM_NuevaSolicitud
-        ' Both timers are enabled at design time and keep ticking while this dialog is open.
+        ' Both timers keep ticking while this dialog is open.
         FormNuevo.ShowDialog()
 
         ' An empty filter text is passed here, whatever the textbox still holds.

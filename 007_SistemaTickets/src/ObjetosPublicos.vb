@@ -41,14 +41,12 @@ Module ObjetosPublicos
     End Sub
 
     ''' <summary>
-    ''' Crea la base local de tickets desde la plantilla si falta, y llena los catálogos vacíos.
+    ''' Crea las tablas que falten en la base local de tickets desde la plantilla, y llena los catálogos vacíos.
     ''' </summary>
     Public Sub ValidaTablas()
         TablasSistemaTieckets.CargaScriptXml(RutaDataTemplate & "\TICKETS.xml")
         Dim Alta As New CreateTablesEBS(AppId, UsuarioPublico.UserName)
-        If Not IO.File.Exists(RutaTickets) Then
-            Alta.CrearTablas(RutaTickets, TablasSistemaTieckets)
-        End If
+        Alta.CrearTablas(RutaTickets, TablasSistemaTieckets)
         For Each Catalogo In {New With {.Tabla = "DEPARTAMENTO", .Valores = {"SISTEMAS", "ADMINISTRACION", "VENTAS", "ALMACEN"}},
                               New With {.Tabla = "PRIORIDAD", .Valores = {"BAJA", "MEDIA", "ALTA"}}}
             If Ac.Access_CountRegistros(Ac.Access_Conexion(RutaTickets), Catalogo.Tabla) = 0 Then

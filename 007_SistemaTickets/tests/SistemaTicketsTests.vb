@@ -31,8 +31,9 @@ Public Class SistemaTicketsTests
         Return Forma
     End Function
 
+    ''' <summary>The tickets the grid shows.</summary>
     Shared Function Filas(ByVal Forma As FORM_Principal) As DataRow()
-        Return CType(Forma.DATAGRID_Solicitudes.DataSource, DataTable).Select()
+        Return Forma.DATAGRID_Solicitudes.Rows.Cast(Of DataGridViewRow).Where(Function(f) Not f.IsNewRow).Select(Function(f) CType(f.DataBoundItem, DataRowView).Row).ToArray()
     End Function
 
     <Fact>
@@ -51,6 +52,36 @@ Public Class SistemaTicketsTests
     End Sub
 
     <Fact>
+    Public Sub InicioLento_CreaLasTablasYRefrescaLaLista()
+        EnProceso(Instalacion(), NameOf(InicioLento))
+    End Sub
+
+    ''' <summary>
+    ''' A login that answers only after the refresh timer (made faster) has had time to tick, over the empty
+    ''' tickets file such a start used to leave; then a ticket saved elsewhere shows on the next refresh.
+    ''' </summary>
+    Public Shared Sub InicioLento()
+        ValidaDirectorios()
+        File.WriteAllText(RutaTickets, "")
+        Dim Forma As New FORM_Principal
+        Forma.TIMER_Refresh.Interval = 100
+        Dim Tarde As New Windows.Forms.Timer With {.Interval = 1000}
+        AddHandler Tarde.Tick, Sub()
+                                   Tarde.Stop()
+                                   Responde("Admin", "Admin2014")
+                               End Sub
+        Tarde.Start()
+        Forma.Show()
+        Assert.Empty(Filas(Forma))
+        InsertarTicket(#12/1/2026#, "Admin", "ana", "SISTEMAS", "La impresora no imprime", "ALTA", "PENDIENTE")
+        Assert.True(Espera(Function()
+                               Application.DoEvents()
+                               Return Filas(Forma).Length = 1
+                           End Function))
+        Assert.False(Forma.DATAGRID_Solicitudes.Columns("RowId").Visible)
+    End Sub
+
+    <Fact>
     Public Sub Filtro_ReduceLaListaPorElCampoElegido()
         EnProceso(Instalacion(), NameOf(Filtro))
     End Sub
@@ -63,6 +94,7 @@ Public Class SistemaTicketsTests
         Forma.COMBO_CampoFiltro.Text = "Solicitante"
         Forma.TEXTBOX_Filtro.Text = "lu"
         Assert.Equal({"Sin correo"}, Filas(Forma).Select(Function(f) CStr(f("Descripcion"))))
+        Assert.False(Forma.DATAGRID_Solicitudes.Columns("RowId").Visible)
         Forma.TEXTBOX_Filtro.Text = ""
         Assert.Equal(2, Filas(Forma).Length)
     End Sub
@@ -89,6 +121,7 @@ Public Class SistemaTicketsTests
         Assert.True(Visto)
         Dim Nueva As DataRow = Filas(Forma).Last()
         Assert.Equal({"3", "Admin", "ALMACEN", "Sin red", "BAJA", "PENDIENTE"}, {"NumTicket", "Solicitante", "Departamento", "Descripcion", "Prioridad", "Estatus"}.Select(Function(c) CStr(Nueva(c))))
+        Assert.False(Forma.DATAGRID_Solicitudes.Columns("RowId").Visible)
 
         AlAbrir(Of FORM_NuevaSolicitud)(Sub(Dialogo)
                                             Dialogo.TEXTBOX_Descripcion.Text = "No se guarda"
