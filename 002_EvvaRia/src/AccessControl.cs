@@ -219,22 +219,24 @@ namespace EvvaRia
 
                 String CamposAInsertar = "";
                 String ValoresAInsertar = "";
+                List<object> Parametros = new List<object>();
 
                 int max = Campos.Count();
                 for (int Incr = 0; Incr < max; Incr++)
                 {
-                    if (Tipo[Incr].ToUpper().Substring(0, 3) == "INT")
+                    if (Tipo[Incr].ToUpper().StartsWith("INT"))
                     {
                         if (Valores[Incr] == null)
                         {
-                            Valores[Incr] = "-1";
+                            Parametros.Add("-1");
                         }
                         else
                         {
-                            Valores[Incr] = Valores[Incr];
+                            Parametros.Add(Valores[Incr]);
                         }
+                        Valores[Incr] = "?";
                     }
-                    else if (Tipo[Incr].ToUpper().Substring(0, 4) == "DATE")
+                    else if (Tipo[Incr].ToUpper().StartsWith("DATE"))
                     {
                         Valores[Incr] = "'" + (Valores[Incr] ?? "").Replace("'", "''") + "'";
                         Valores[Incr] = Valores[Incr].Replace("p. m.", "pm");
@@ -257,7 +259,7 @@ namespace EvvaRia
 
                 Comandos = Comandos + CamposAInsertar + ValoresAInsertar;
 
-                if (Access_QueryExe(Conexion, Comandos) == null)
+                if (Access_QueryExe(Conexion, Comandos, Parametros.ToArray()) == null)
                     return false;
 
                 return true;
@@ -286,17 +288,19 @@ namespace EvvaRia
             {
                 String Comandos = "UPDATE " + Tabla + " SET ";
                 String ValoresAInsertar = "";
+                List<object> Parametros = new List<object>();
 
                 DataTable Tabla1 = new DataTable();
 
                 int max = Campos.Count();
                 for (int Incr = 0; Incr < max; Incr++)
                 {
-                    if (Tipo[Incr].ToUpper().Substring(0, 3) == "INT")
+                    if (Tipo[Incr].ToUpper().StartsWith("INT"))
                     {
-                        Valores[Incr] = Valores[Incr];
+                        Parametros.Add(Valores[Incr] ?? "-1");
+                        Valores[Incr] = "?";
                     }
-                    else if (Tipo[Incr].ToUpper().Substring(0, 4) == "DATE")
+                    else if (Tipo[Incr].ToUpper().StartsWith("DATE"))
                     {
                         Valores[Incr] = "'" + (Valores[Incr] ?? "").Replace("'", "''") + "'";
                         Valores[Incr] = Valores[Incr].Replace("p. m.", "pm");
@@ -318,7 +322,7 @@ namespace EvvaRia
 
                 Comandos = Comandos + ValoresAInsertar;
 
-                Tabla1 = Access_QueryExe(Conexion, Comandos);
+                Tabla1 = Access_QueryExe(Conexion, Comandos, Parametros.ToArray());
                 if (Tabla1 == null)
                     return false;
 
@@ -348,8 +352,12 @@ namespace EvvaRia
             {
                 String Comandos = "DELETE FROM " + Tabla + " WHERE " + CampoLlave + "=";
                 String ValoresAInsertar = "";
+                object[] Parametros = new object[0];
                 if (TipoLlave == "INT")
-                    ValorLlave = ValorLlave;
+                {
+                    Parametros = new object[] { ValorLlave };
+                    ValorLlave = "?";
+                }
                 else if (TipoLlave == "DATE")
                     ValorLlave = ValorLlave;
                 else
@@ -358,7 +366,7 @@ namespace EvvaRia
                 ValoresAInsertar = ValoresAInsertar + ValorLlave;
 
                 Comandos = Comandos + ValoresAInsertar;
-                TablaConsulta = Access_QueryExe(Conexion, Comandos);
+                TablaConsulta = Access_QueryExe(Conexion, Comandos, Parametros);
                 if (TablaConsulta == null)
                     return false;
 
@@ -526,8 +534,9 @@ namespace EvvaRia
             if (Access_DB(Conexion).Equals(string.Empty))
                 return new String[0];
 
+            Boolean Conectado = false;
             if (!Access_ConexionAbierta)
-                Access_AbrirConexion(Conexion);
+                Conectado = Access_AbrirConexion(Conexion);
 
             if (Access_ConexionAbierta)
             {
@@ -541,6 +550,9 @@ namespace EvvaRia
                     foreach (DataRow row in SchemaTables.Rows)
                         UserTables.Add(row.ItemArray[2]);
                 }
+
+                if (Conectado)
+                    Access_CerrarConexion();
 
                 return UserTables.ToArray();
             }
@@ -556,11 +568,11 @@ namespace EvvaRia
             try
             {
                 if (!Access_ConexionAbierta)
-                    Access_AbrirConexion(Conexion);
+                    Conectado = Access_AbrirConexion(Conexion);
 
                 Llaves = DBconect.GetOleDbSchemaTable(System.Data.OleDb.OleDbSchemaGuid.Primary_Keys, null);
 
-                if (!Access_ConexionAbierta)
+                if (Conectado)
                     Access_CerrarConexion();
 
                 if (Detalle)
@@ -586,7 +598,7 @@ namespace EvvaRia
             }
             catch (Exception)
             {
-                if (!Access_ConexionAbierta)
+                if (Conectado)
                     Access_CerrarConexion();
 
                 return null;
@@ -596,7 +608,7 @@ namespace EvvaRia
 
         #region  CONEXION A LA BASE DE DATOS
 
-        public DataTable Access_QueryExe(string Conexion, string Comandos)
+        public DataTable Access_QueryExe(string Conexion, string Comandos, params object[] Parametros)
         {
             DataTable Tabla;
 
@@ -610,6 +622,8 @@ namespace EvvaRia
 
                 Tabla = new DataTable();
                 OleDbDataAdapter Adap1 = new OleDbDataAdapter(Comandos, DBconect);
+                foreach (object Parametro in Parametros)
+                    Adap1.SelectCommand.Parameters.AddWithValue("?", Parametro);
 
                 Adap1.Fill(Tabla);
 
@@ -723,8 +737,11 @@ namespace EvvaRia
                 }
             }
 
-            if (Inicio == 0 || Fin == 0)
+            if (Inicio == 0)
                 return "";
+
+            if (Fin == 0)
+                Largo = Cadena.Length - Inicio;
 
             return Cadena.Substring(Inicio, Largo);
         }

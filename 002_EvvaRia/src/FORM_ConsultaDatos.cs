@@ -189,6 +189,7 @@ namespace EvvaRia
                 }
             }
 
+            string campoBusqueda = COMBO_CampoBusqueda.Text;
             COMBO_CampoBusqueda.Items.Clear();
             for (i = 0; i < DATAGRID_Consulta.Columns.Count; i++)
             {
@@ -198,8 +199,9 @@ namespace EvvaRia
                 }
             }
 
-            // The default column is set as text even when it is not in the list.
-            COMBO_CampoBusqueda.Text = ColumnDefault;
+            // The column picked for the search stays; at first it is the default column, set as
+            // text even when it is not in the list.
+            COMBO_CampoBusqueda.Text = campoBusqueda == "" ? ColumnDefault : campoBusqueda;
 
 
             //Ajuste dinamico de formato desdel la Invoca

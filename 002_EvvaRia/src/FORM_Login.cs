@@ -78,14 +78,16 @@ namespace EvvaRia
         {
             switch (e.KeyValue)
             {
-                // Exceptions from sign-in are swallowed here, so Enter fails silently where the
-                // button would throw.
+                // A sign-in that fails with an exception shows its message.
                 case (int)Keys.Enter:
                     try
                     {
                         IniciarSesion();
                     }
-                    catch { }
+                    catch (Exception ex)
+                    {
+                        MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
+                    }
                     break;
                 // Delete is matched but does nothing.
                 case (int)Keys.Delete:

@@ -25,31 +25,34 @@ namespace EvvaRia
                 r.Headers.Set(HttpRequestHeader.KeepAlive, "300");
 
                 StringBuilder result = new StringBuilder("");
-                WebResponse wrsp = r.GetResponse();
-                StreamReader sr = new StreamReader(wrsp.GetResponseStream(), Encoding.UTF8);
-                string tmp = "";
-
-                tmp = sr.ReadLine();
-                if (tmp != null)
+                using (WebResponse wrsp = r.GetResponse())
+                using (StreamReader sr = new StreamReader(wrsp.GetResponseStream(), Encoding.UTF8))
                 {
-                    result.Append(tmp);
-                }
+                    string tmp = "";
 
-                while (tmp != null)
-                {
                     tmp = sr.ReadLine();
                     if (tmp != null)
                     {
-                        result.Append("\r\n" + tmp);
+                        result.Append(tmp);
                     }
-                }
 
-                sr.Close();
-                return result.ToString();
+                    while (tmp != null)
+                    {
+                        tmp = sr.ReadLine();
+                        if (tmp != null)
+                        {
+                            result.Append("\r\n" + tmp);
+                        }
+                    }
+
+                    sr.Close();
+                    return result.ToString();
+                }
             }
-            catch (Exception ex)
+            catch (Exception)
             {
-                return ex.Message;
+                // A page that can't be read has no text.
+                return "";
             }
 
         }

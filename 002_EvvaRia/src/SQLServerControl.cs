@@ -5,6 +5,7 @@ using System.Data;
 using System.Data.SqlClient;
 using System.Globalization;
 using System.Linq;
+using System.Text.RegularExpressions;
 
 namespace EvvaRia
 {
@@ -163,6 +164,8 @@ namespace EvvaRia
                             SQLTransaccion.Rollback();
                         break;
                 }
+                // A rollback to a save point keeps the transaction open.
+                _Transaccion = TipoTermino == TypeFinishedTransaction.Rollback && TransaccionOPuntoAlmacenamiento != "";
                 return true;
             }
             catch (Exception ex)
@@ -249,10 +252,8 @@ namespace EvvaRia
         {
             try
             {
-                ScriptSQL = ScriptSQL.Replace("AUTOINCREMENT", "INT");
-                ScriptSQL = ScriptSQL.Replace("DOUBLE", "FLOAT");
-                ScriptSQL = ScriptSQL.Replace("DATE", "DATETIME");
-                ScriptSQL = ScriptSQL.Replace("UPDATETIME", "UPDATE");
+                // Access type names become SQL Server's; quoted text and other words stay as they are.
+                ScriptSQL = Regex.Replace(ScriptSQL, @"'[^']*'|\b(AUTOINCREMENT|DOUBLE|DATE)\b", m => m.Value == "AUTOINCREMENT" ? "INT" : m.Value == "DOUBLE" ? "FLOAT" : m.Value == "DATE" ? "DATETIME" : m.Value);
                 DataSet ds = new DataSet();
 
                 bool ConectarSW = !this.Conectado;
@@ -260,6 +261,8 @@ namespace EvvaRia
                     this.Conectar();
 
                 SqlDataAdapter da = new SqlDataAdapter(ScriptSQL, conn);
+                if (Transaccion)
+                    da.SelectCommand.Transaction = SQLTransaccion;
                 da.Fill(ds);
 
                 if (ConectarSW)
@@ -282,18 +285,20 @@ namespace EvvaRia
         public bool EjecutaQueryWithParameters(string ScriptSQL, string[] Campos, string[] Tipo, object[] Valores)
         {
             bool Resultado = false;
-            using (var cnx = conn)
+            bool ConectarSW = conn.State == ConnectionState.Closed;
             {
                 using (SqlCommand cmd = new SqlCommand(ScriptSQL, conn))
                 {
                     cmd.CommandType = System.Data.CommandType.Text;
+                    if (Transaccion)
+                        cmd.Transaction = SQLTransaccion;
                     for (int i = 0; i < Campos.Count(); i++)
                     {
                         cmd.Parameters.AddWithValue("@" + Campos[i], Valores[i]);
                     }
                     try
                     {
-                        if (conn.State == ConnectionState.Closed)
+                        if (ConectarSW)
                             Conectar();
                         Resultado = (cmd.ExecuteNonQuery() > 0);
                     }
@@ -309,7 +314,7 @@ namespace EvvaRia
                     }
                     finally
                     {
-                        if (conn.State == ConnectionState.Open)
+                        if (ConectarSW && conn.State == ConnectionState.Open)
                             Desconectar();
                     }
                 }
@@ -537,7 +542,12 @@ namespace EvvaRia
         }
         public bool CampoExiste(string Tabla, string Campo)
         {
+            bool ConectarSW = !this.Conectado;
+            if (ConectarSW)
+                this.Conectar();
             DataTable dt = conn.GetSchema("Columns");
+            if (ConectarSW)
+                this.Desconectar();
             DataRow[] rows = dt.Select("TABLE_NAME='" + (Tabla ?? "").Replace("'", "''") + "' AND COLUMN_NAME='" + (Campo ?? "").Replace("'", "''") + "'");
             if (rows.Length > 0) return true;
             else return false;
@@ -547,7 +557,7 @@ namespace EvvaRia
         {
             string CamposTipo = "";
 
-            if (Campos_y_Tipo[0].ToUpper().Contains(ClavePrimaria.ToUpper()))
+            if (ClavePrimaria != "" && Campos_y_Tipo[0].ToUpper().Contains(ClavePrimaria.ToUpper()))
             {
                 CamposTipo = "(" + Campos_y_Tipo[0] + " IDENTITY(1,1)";
             }
@@ -651,11 +661,15 @@ namespace EvvaRia
                 }
                 cmd.CommandType = CommandType.StoredProcedure;
                 cmd.Connection = conn;
+                if (Transaccion)
+                    cmd.Transaction = SQLTransaccion;
                 bool ConectarSW = !this.Conectado;
                 if (ConectarSW)
                     this.Conectar();
 
                 SqlDataReader lector = cmd.ExecuteReader();
+                // Closing the reader frees the connection and fills the output parameters.
+                lector.Close();
 
                 if (ConectarSW)
                     this.Desconectar();
@@ -786,7 +800,9 @@ namespace EvvaRia
                 parRet = new SqlParameter(Nombre, sqlTipo);
             else
                 parRet = new SqlParameter(Nombre, sqlTipo, ParSize);
-            parRet.Value = tipo;
+            // "Nombre=Tipo=Valor": the value follows the type.
+            if (NombreParToValue.Length > 2)
+                parRet.Value = NombreParToValue[2];
             return parRet;
         }
 
@@ -801,14 +817,14 @@ namespace EvvaRia
                 string ValoresSQL = "";
                 for (int i = 0; i < Campos.Count(); i++)
                 {
-                    if (Tipo[i].ToUpper().Substring(0, 3) == "INT")
+                    if (Tipo[i].ToUpper().StartsWith("INT"))
                     {
                         if (Valores[i] == null)
                             Valores[i] = "-1";
                         else
                             Valores[i] = ValorNumericoSQL(Valores[i]);
                     }
-                    else if (Tipo[i].ToUpper().Substring(0, 4) == "DATE")
+                    else if (Tipo[i].ToUpper().StartsWith("DATE"))
                     {
                         try { Valores[i] = "'" + FechaSQLServer(Convert.ToDateTime(Valores[i])) + "'"; }
                         catch { }
@@ -886,12 +902,14 @@ namespace EvvaRia
                 DataSet dsTemp = new DataSet();
                 for (int i = 0; i < Campos.Count(); i++)
                 {
-                    if (Tipo[i].ToUpper().Substring(0, 3) == "INT")
+                    if (Tipo[i].ToUpper().StartsWith("INT"))
                     {
-                        if (Valores[i] != null)
+                        if (Valores[i] == null)
+                            Valores[i] = "-1";
+                        else
                             Valores[i] = ValorNumericoSQL(Valores[i]);
                     }
-                    else if (Tipo[i].ToUpper().Substring(0, 4) == "DATE")
+                    else if (Tipo[i].ToUpper().StartsWith("DATE"))
                     {
                         Valores[i] = "'" + FechaSQLServer(Convert.ToDateTime(Valores[i])) + "'";
                     }

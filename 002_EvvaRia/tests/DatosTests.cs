@@ -13,11 +13,15 @@ public class DatosTests
     public void AccessControl_TablasCamposYRegistrosEnUnArchivo()
     {
         AccessControl ac = new AccessControl { MsgBoxesAccess = false };
-        string con = ac.Access_Conexion(Path.Combine(Ayuda.CarpetaNueva(), "prueba.ebsdb"));
+        string ruta = Path.Combine(Ayuda.CarpetaNueva(), "prueba.ebsdb");
+        string con = ac.Access_Conexion(ruta);
 
-        Assert.True(ac.Access_CrearTabla(con, "CLIENTE", new[] { "Id AUTOINCREMENT", "NOMBRE TEXT(50)", "EDAD INT" }, "Id"));
+        Assert.True(ac.Access_CrearTabla(con, "CLIENTE", new[] { "Id AUTOINCREMENT", "NOMBRE TEXT(50)", "EDAD INT", "VIP BIT" }, "Id"));
         Assert.False(ac.Access_CrearTabla(con, "CLIENTE", new[] { "Id AUTOINCREMENT" }, "Id"));
-        Assert.True(ac.Access_InsertInTabla(con, "CLIENTE", new[] { "NOMBRE", "EDAD" }, new[] { "TEXT(50)", "INT" }, new[] { "O'Neil", "30" }));
+        // The password ends the connection string; a Data Source at the end still names the file.
+        Assert.Equal("x", ac.Access_Password(ac.Access_Conexion("datos.ebsdb", "u", "x")));
+        Assert.True(ac.Access_TablaExiste("Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" + ruta, "CLIENTE"));
+        Assert.True(ac.Access_InsertInTabla(con, "CLIENTE", new[] { "NOMBRE", "EDAD", "VIP" }, new[] { "TEXT(50)", "INT", "BIT" }, new[] { "O'Neil", "30", "1" }));
         Assert.True(ac.Access_InsertInTabla(con, "CLIENTE", new[] { "NOMBRE", "EDAD" }, new[] { "TEXT(50)", "INT" }, new[] { "Luis", null }));
         Assert.False(ac.Access_InsertInTabla(con, "NO_EXISTE", new[] { "NOMBRE" }, new[] { "TEXT(50)" }, new[] { "x" }));
         Assert.True(ac.Access_UpdateInTabla(con, "CLIENTE", new[] { "EDAD" }, new[] { "INT" }, new[] { "31" }, "NOMBRE='O''Neil'"));
@@ -155,6 +159,12 @@ public class DatosTests
             consulta.Show();
             Assert.Equal(new[] { "Luis", "Lucía" }, consulta.Dt.Rows.Cast<DataRow>().Select(r => r["NOMBRE"]));
             consulta.TEXTBOX_TextBus.Text = "cí";
+            Assert.Equal("Lucía", consulta.Dt.Rows.Cast<DataRow>().Single()["NOMBRE"]);
+
+            // The column picked stays picked from one keystroke to the next.
+            consulta.COMBO_CampoBusqueda.Text = "RowId";
+            consulta.TEXTBOX_TextBus.Text = "";
+            consulta.TEXTBOX_TextBus.Text = "3";
             Assert.Equal("Lucía", consulta.Dt.Rows.Cast<DataRow>().Single()["NOMBRE"]);
         }
 

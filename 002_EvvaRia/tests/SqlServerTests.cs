@@ -46,6 +46,7 @@ public class SqlServerTests : IDisposable
         Assert.True(sc.TablaExiste("cliente"));
         Assert.Equal(new[] { "RowId", "NOMBRE", "SALDO", "ALTA" }, sc.ListaCampos("CLIENTE").Rows.Cast<DataRow>().Select(r => (string)r["COLUMN_NAME"]));
         Assert.True(sc.AgregarCampoInTabla("CLIENTE", "ACTIVO", "INT"));
+        Assert.True(new SQLServerControl { CadenaConeccion = sc.CadenaConeccion }.CampoExiste("CLIENTE", "ACTIVO"));
         sc.Conectar();
         Assert.True(sc.CampoExiste("CLIENTE", "ACTIVO"));
         Assert.False(sc.CampoExiste("CLIENTE", "OTRO"));
@@ -66,6 +67,11 @@ public class SqlServerTests : IDisposable
         Assert.Equal(2, sc.FilasAfectadas);
         Assert.True(sc.EjecutaScriptPorLotes("DELETE FROM CLIENTE WHERE RowId = 2" + (char)1 + "INSERT INTO NO_EXISTE VALUES(1)" + (char)1));
         Assert.Contains("NO_EXISTE", sc.LogErroresTemp);
+
+        // Quoted text keeps Access type names, a three-letter type is quoted, a null number is -1 as on insert.
+        Assert.True(sc.InsertaEnTabla("CLIENTE", new[] { "NOMBRE", "SALDO" }, new[] { "TEXT(50)", "BIT" }, new object[] { "UPDATE DATE", "1" }));
+        Assert.True(sc.ActualizaEnTabla("CLIENTE", new[] { "ACTIVO" }, new[] { "INT" }, new object[] { null }, "SALDO=1"));
+        Assert.Equal(new object[] { "UPDATE DATE", -1L }, sc.EjecutaQuery("SELECT NOMBRE, ACTIVO FROM CLIENTE WHERE SALDO=1").Tables[0].Rows[0].ItemArray);
         Assert.True(sc.BorrarTabla("CLIENTE"));
         Assert.False(sc.TablaExiste("CLIENTE"));
     }
@@ -85,6 +91,9 @@ public class SqlServerTests : IDisposable
 
         Assert.True(sc.IniciarTransaccion("otra"));
         sc.EjecutaScript("INSERT INTO MOVIMIENTO VALUES(3, 'tres')");
+        // Queries and parameterised statements run inside the open transaction.
+        Assert.True(sc.EjecutaQueryWithParameters("INSERT INTO MOVIMIENTO VALUES(@ID, @CONCEPTO)", new[] { "ID", "CONCEPTO" }, null, new object[] { 4, "cuatro" }));
+        Assert.Equal(3L, sc.EjecutaQuery("SELECT COUNT(*) FROM MOVIMIENTO").Tables[0].Rows[0][0]);
         Assert.True(sc.FinalizaTransaccion(SQLServerControl.TypeFinishedTransaction.Rollback));
 
         Assert.Equal(new[] { "uno" }, new SQLServerControl { CadenaConeccion = sc.CadenaConeccion }.EjecutaQuery("SELECT CONCEPTO FROM MOVIMIENTO").Tables[0].Rows.Cast<DataRow>().Select(r => (string)r[0]));
@@ -100,9 +109,12 @@ public class SqlServerTests : IDisposable
 
         SqlParameterCollection parametros = new SqlCommand().Parameters;
         parametros.AddWithValue("@nombre", "Ana");
-        parametros.AddWithValue("@sueldo", 1500.5);
+        parametros.Add(sc.ConvertStringParameterEbsToSQLParameter("@sueldo=FLOAT=1500.5"));
+        // On a connection the caller opened, the next query runs after the procedure.
+        sc.Conectar();
         Assert.NotNull(sc.EjecutaProcedimientoAlmacenado("AltaEmpleado", parametros));
         Assert.Equal(1500.5, sc.EjecutaQuery("SELECT SUELDO FROM EMPLEADO WHERE NOMBRE='Ana'").Tables[0].Rows[0][0]);
+        sc.Desconectar();
     }
 
     [Fact]

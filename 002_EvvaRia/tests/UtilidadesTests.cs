@@ -91,6 +91,7 @@ public class UtilidadesTests
                 File.WriteAllText(Path.Combine(publicado, "version.txt"), reportada + "\n");
                 Assert.False(version.ActualizaSistema(url, "Prueba", "EvvaRia.Tests", false));
                 Assert.False(version.ActualizaSistema("http://127.0.0.1:1", "Prueba", "EvvaRia.Tests", false));
+                Assert.Equal("", new HttpPageCodeEBS().Code("http://127.0.0.1:1/version.txt"));
                 Assert.False(File.Exists(paquete));
 
                 File.WriteAllText(Path.Combine(publicado, "version.txt"), "1.0.1");

@@ -2,6 +2,7 @@
 // does not implement. Only the members that EvvaRia's AccessControl calls, compiled into EvvaRia; the
 // work is handed on to SQLite (Debian's Mono.Data.Sqlite). The database file is the connection's
 // Data Source, with its separators normalised.
+using System.Collections.Generic;
 using System.Data.Common;
 using System.IO;
 using System.Text.RegularExpressions;
@@ -57,43 +58,65 @@ namespace System.Data.OleDb
         }
 
         // Access SQL that SQLite reads otherwise: AUTOINCREMENT as a column type, and SELECT ... INTO.
-        internal DataTable Ejecuta(string sql)
+        internal DataTable Ejecuta(string sql, params object[] parametros)
         {
             sql = Regex.Replace(sql, @"\bAUTOINCREMENT\b", "INTEGER", RegexOptions.IgnoreCase);
             sql = Regex.Replace(sql, @"^\s*SELECT\s+(.+?)\s+INTO\s+(\S+)\s+FROM\s", "CREATE TABLE $2 AS SELECT $1 FROM ", RegexOptions.IgnoreCase | RegexOptions.Singleline);
             DataTable tabla = new DataTable();
             using (SqliteCommand comando = new SqliteCommand(sql, Sqlite))
-            using (SqliteDataReader lector = comando.ExecuteReader())
             {
-                for (int i = 0; i < lector.FieldCount; i++)
-                    tabla.Columns.Add(lector.GetName(i), lector.GetFieldType(i));
-                while (lector.Read())
+                // The ? marks take the values in order.
+                foreach (object valor in parametros)
+                    comando.Parameters.Add(new SqliteParameter { Value = valor ?? DBNull.Value });
+                using (SqliteDataReader lector = comando.ExecuteReader())
                 {
-                    object[] valores = new object[lector.FieldCount];
-                    for (int i = 0; i < valores.Length; i++)
+                    for (int i = 0; i < lector.FieldCount; i++)
+                        tabla.Columns.Add(lector.GetName(i), lector.GetFieldType(i));
+                    while (lector.Read())
                     {
-                        try
+                        object[] valores = new object[lector.FieldCount];
+                        for (int i = 0; i < valores.Length; i++)
                         {
-                            valores[i] = lector.GetValue(i);
+                            try
+                            {
+                                valores[i] = lector.GetValue(i);
+                            }
+                            catch (FormatException)
+                            {
+                                // Access keeps dates as dates; here they are text in this machine's format.
+                                DateTime fecha;
+                                valores[i] = DateTime.TryParse(lector.GetString(i), out fecha) ? (object)fecha : DBNull.Value;
+                            }
                         }
-                        catch (FormatException)
-                        {
-                            // Access keeps dates as dates; here they are text in this machine's format.
-                            DateTime fecha;
-                            valores[i] = DateTime.TryParse(lector.GetString(i), out fecha) ? (object)fecha : DBNull.Value;
-                        }
+                        tabla.Rows.Add(valores);
                     }
-                    tabla.Rows.Add(valores);
                 }
             }
             return tabla;
         }
     }
 
+    public class OleDbParameterCollection
+    {
+        internal readonly List<object> Valores = new List<object>();
+
+        public void AddWithValue(string nombre, object valor)
+        {
+            Valores.Add(valor);
+        }
+    }
+
+    public class OleDbCommand
+    {
+        public OleDbParameterCollection Parameters { get; } = new OleDbParameterCollection();
+    }
+
     public class OleDbDataAdapter
     {
         readonly string Sql;
         readonly OleDbConnection Conexion;
+
+        public OleDbCommand SelectCommand { get; } = new OleDbCommand();
 
         public OleDbDataAdapter(string sql, OleDbConnection conexion)
         {
@@ -103,7 +126,7 @@ namespace System.Data.OleDb
 
         public int Fill(DataTable tabla)
         {
-            tabla.Merge(Conexion.Ejecuta(Sql));
+            tabla.Merge(Conexion.Ejecuta(Sql, SelectCommand.Parameters.Valores.ToArray()));
             return tabla.Rows.Count;
         }
     }
