@@ -155,9 +155,10 @@ Module Archivos
         End If
 
         ' This runs backwards. The loop adds 1 and the body subtracts 2, so xi falls by one per
-        ' pass until it drops below 1. The last dot in the path is the one returned.
+        ' pass until it drops below 1 or reaches a separator. The last dot in the file name is the
+        ' one returned.
         For xi = Len(DirFile) To Len(DirFile)
-            If xi < 1 Then
+            If xi < 1 OrElse Mid(DirFile, xi, 1) = Usar Then
                 Exit For
             End If
             If Mid(DirFile, xi, 1) = "." Then
@@ -249,13 +250,13 @@ Module Archivos
 
                 Archivos = ListArchivos(Carpetas(xi))
                 For xj = 0 To Archivos.Count - 1
-                    FileCopy(Archivos(xj), DirectorioDestino & "\" & CarpetaHost(Directorio) & "\" & CarpetaHost(Carpetas(xi)) & "\" & FileNameExt(Archivos(xj)))
+                    FileCopy(Archivos(xj), DirectorioDestino & "\" & CarpetaHost(Directorio) & "\" & CarpetaHost(Carpetas(xi)) & "\" & CarpetaHost(Archivos(xj)))
                 Next
             Next
 
             Archivos = ListArchivos(Directorio)
             For xi = 0 To Archivos.Count - 1
-                FileCopy(Archivos(xi), DirectorioDestino & "\" & CarpetaHost(Directorio) & "\" & FileNameExt(Archivos(xi)))
+                FileCopy(Archivos(xi), DirectorioDestino & "\" & CarpetaHost(Directorio) & "\" & CarpetaHost(Archivos(xi)))
             Next
 
             Return True

@@ -55,13 +55,14 @@ Module Control_Archivos
         FileOpen(LeerFile, FileConfig, OpenMode.Input)
         Dim Canal As String = "X"
         Dim Sucursal As String = "X"
-        While Not EOF(1)
+        While Not EOF(LeerFile)
             LineRead = LineInput(LeerFile)
-            If LineRead = "CANAL" Then
+            ' A label on the last line has no value and leaves "X".
+            If LineRead = "CANAL" AndAlso Not EOF(LeerFile) Then
                 Canal = LineInput(LeerFile)
                 Canal = Trim(Canal)
             End If
-            If LineRead = "SUCURSAL" Then
+            If LineRead = "SUCURSAL" AndAlso Not EOF(LeerFile) Then
                 Sucursal = LineInput(LeerFile)
                 Sucursal = Trim(Sucursal)
             End If
@@ -135,10 +136,10 @@ ErrC:
                 CreaArchivo(Application.StartupPath & "\configuracion.cfg", DatosFile, False)
             End If
         Catch ex As Exception
-
+            ' A file that can't be written gives "", which FileConfig checks.
+            Return ""
         End Try
 
-        ' This path is returned even when writing failed.
         Return Application.StartupPath & "\configuracion.cfg"
 
     End Function
@@ -221,7 +222,7 @@ ErrFCfg:
         LineRead = ""
         Dim Lineas As String = ""
         ' Lines are concatenated with no separator between them.
-        While Not EOF(1)
+        While Not EOF(LeerFile)
             LineRead = LineInput(LeerFile)
             Lineas = Lineas & LineRead
         End While
@@ -252,7 +253,7 @@ Err:
         ' is discarded, and the remaining nonblank lines form Lineas_Abajo. Blank lines are
         ' dropped. For example, for CANAL/01/SUCURSAL/01/END with label "SUCURSAL" and {"05"}, the
         ' result is CANAL/01/SUCURSAL/05/END.
-        While Not EOF(1)
+        While Not EOF(LeerFile)
             LineaPivote3 = LineInput(LeerFile)
             If LineaPivote3 = Palabra_Clave Then
                 Lineas_Arriba = LineaPivote2 & vbCrLf & LineaPivote3
@@ -285,6 +286,8 @@ Err:
 
         Return True
 Err:
+        ' The file opened above is closed, so a later open of it works.
+        FileClose()
         Return False
     End Function
 

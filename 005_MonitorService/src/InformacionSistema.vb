@@ -18,12 +18,17 @@ Module InformacionSistema
             Application.DoEvents()
             textinfo = "Información del Procesador" & vbNewLine
             textinfo = textinfo & "Procesador: " & mc("caption").ToString & vbNewLine & vbNewLine
+            ' The BIOS and the system have their own classes; a value left empty reads as "".
             textinfo = textinfo & "Información del Bios" & vbNewLine
-            textinfo = textinfo & "versión del Bios : " & mc("version").ToString & vbNewLine & vbNewLine
+            For Each bios As System.Management.ManagementObject In New System.Management.ManagementObjectSearcher("SELECT * FROM Win32_BIOS").Get()
+                textinfo = textinfo & "versión del Bios : " & bios("version") & vbNewLine & vbNewLine
+            Next
             textinfo = textinfo & "Información del SO" & vbNewLine
-            textinfo = textinfo & "Nombre: " & mc("name").ToString & vbNewLine
-            textinfo = textinfo & "Versión: " & mc("version").ToString & vbNewLine
-            textinfo = textinfo & "Manufacturer: " & mc("manufacturer").ToString & vbNewLine & vbNewLine
+            For Each so As System.Management.ManagementObject In New System.Management.ManagementObjectSearcher("SELECT * FROM Win32_OperatingSystem").Get()
+                textinfo = textinfo & "Nombre: " & so("name") & vbNewLine
+                textinfo = textinfo & "Versión: " & so("version") & vbNewLine
+                textinfo = textinfo & "Manufacturer: " & so("manufacturer") & vbNewLine & vbNewLine
+            Next
         Next
         Return textinfo
     End Function

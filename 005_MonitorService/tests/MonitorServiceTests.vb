@@ -16,8 +16,11 @@ Public Class MonitorServiceTests
 
         Dim Registro As String = File.ReadAllText(Path.Combine(Carpeta, "MonitorService_Log", Now.ToString("yyMMdd"), "MonitorService_INFO" & Hora & ".log"))
         Assert.StartsWith("INFO: 01-01" & vbNewLine, Registro)
-        Dim Modelo As String = File.ReadAllLines("/proc/cpuinfo").First(Function(l) l.StartsWith("model name")).Split(":"c)(1).Trim()
-        Assert.Contains("Nombre: " & Modelo, Registro)
+        ' The BIOS and system sections describe the BIOS and the system, not the processor.
+        Dim Bios As String = If(File.Exists("/sys/class/dmi/id/bios_version"), File.ReadAllText("/sys/class/dmi/id/bios_version").Trim(), "")
+        Assert.Contains("versión del Bios : " & Bios & vbNewLine, Registro)
+        Dim Sistema As String = File.ReadAllLines("/etc/os-release").First(Function(l) l.StartsWith("PRETTY_NAME=")).Substring(12).Trim(""""c)
+        Assert.Contains("Nombre: " & Sistema & vbNewLine & "Versión: " & File.ReadAllText("/proc/sys/kernel/osrelease").Trim(), Registro)
         Dim Uso As Integer = CInt(Text.RegularExpressions.Regex.Match(Registro, "Uso de CPU: (\d+)%").Groups(1).Value)
         Assert.InRange(Uso, 0, 100)
         Assert.True(File.Exists(Path.Combine(Carpeta, "lortnoc.ctrl")))

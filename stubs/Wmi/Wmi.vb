@@ -1,6 +1,7 @@
 ' Stand-in for WMI, which Mono can't serve: the System.Management members and the GetObject("winmgmts:")
 ' object that 005 MonitorService's InformacionSistema uses, compiled into MonitorService. The values are
-' read from this machine: /proc/cpuinfo, /proc/meminfo, /proc/stat and /sys/class/dmi/id.
+' read from this machine: /proc/cpuinfo, /proc/meminfo, /proc/stat, /proc/sys/kernel, /etc/os-release and
+' /sys/class/dmi/id.
 Imports System.Collections.Generic
 Imports System.IO
 Imports System.Linq
@@ -86,7 +87,7 @@ Namespace Global.System.Management
         End Property
     End Class
 
-    ''' <summary>The instances of Win32_Processor (one per physical processor) or Win32_ComputerSystem.</summary>
+    ''' <summary>The instances of Win32_Processor (one per physical processor), Win32_ComputerSystem, Win32_BIOS or Win32_OperatingSystem.</summary>
     Public Class ManagementObjectCollection
         Implements IEnumerable
 
@@ -106,6 +107,11 @@ Namespace Global.System.Management
                 Objetos.Add(New ManagementObject("Manufacturer", Lee("/sys/class/dmi/id/sys_vendor").Trim(), "Model", Lee("/sys/class/dmi/id/product_name").Trim(),
                                                  "SystemType", If(Environment.Is64BitOperatingSystem, "x64-based PC", "X86-based PC"),
                                                  "TotalPhysicalMemory", CULng(Val(Dato(Campos(Lee("/proc/meminfo")), "MemTotal"))) * 1024UL))
+            ElseIf Clase.Equals("Win32_BIOS", StringComparison.OrdinalIgnoreCase) Then
+                Objetos.Add(New ManagementObject("Version", Lee("/sys/class/dmi/id/bios_version").Trim()))
+            ElseIf Clase.Equals("Win32_OperatingSystem", StringComparison.OrdinalIgnoreCase) Then
+                Dim Sistema As Dictionary(Of String, String) = Campos(Lee("/etc/os-release").Replace("="c, ":"c).Replace("""", ""))
+                Objetos.Add(New ManagementObject("Name", Dato(Sistema, "PRETTY_NAME"), "Version", Lee("/proc/sys/kernel/osrelease").Trim(), "Manufacturer", Dato(Sistema, "NAME")))
             End If
         End Sub
 
