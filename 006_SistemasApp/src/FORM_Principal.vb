@@ -270,8 +270,8 @@ Public Class FORM_Principal
         If ContadorClave > 10 Then
             Login()
             ' Only a user named "Admin" gets the configuration icon, which starts hidden and
-            ' disabled.
-            If UsuarioPublico.UserName = "Admin" Then
+            ' disabled; a login closed without a user changes nothing.
+            If UsuarioPublico IsNot Nothing AndAlso UsuarioPublico.UserName = "Admin" Then
                 PICTURE_Configuracion.Enabled = True
                 PICTURE_Configuracion.Visible = True
             End If

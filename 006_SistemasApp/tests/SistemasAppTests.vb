@@ -96,6 +96,9 @@ Public Class SistemasAppTests
             Clic(Forma)
         Next
         Assert.Null(UsuarioPublico)
+        AlAbrir(Of FORM_Login)(Sub(Dialogo) Dialogo.Close())
+        Clic(Forma)
+        Assert.Null(UsuarioPublico)
         Responde("ana", "clave")
         Clic(Forma)
         Assert.Equal("ana", UsuarioPublico.UserName)
