@@ -48,7 +48,8 @@ Public Class FORM_Espere
                     Try
                         If Not IO.File.Exists(Windows.Forms.Application.StartupPath & "\Ionic.Zip.dll") Then
                             My.Computer.Network.DownloadFile(ActualizadorControl.HostIonicDll & "/Ionic.Zip.dll", Windows.Forms.Application.StartupPath & "\Ionic.Zip.dll")
-                            Shell(Windows.Forms.Application.ExecutablePath, AppWinStyle.MinimizedFocus)
+                            ' The new instance, which loads the library, goes on with the same command.
+                            Shell("""" & Windows.Forms.Application.ExecutablePath & """ " & Comandos, AppWinStyle.MinimizedFocus)
                             End
                         End If
                         My.Computer.Network.DownloadFile(ActualizadorControl.HostVersion & "/ua" & ActualizadorControl.AppId.ToLower & ".dlls", Windows.Forms.Application.StartupPath & "\ua" & ActualizadorControl.AppId.ToLower & ".dlls")
@@ -64,6 +65,7 @@ Public Class FORM_Espere
                 FORM_Config.ShowDialog()
             End If
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
         End
     End Sub

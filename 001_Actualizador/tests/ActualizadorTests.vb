@@ -69,14 +69,18 @@ Public Class ActualizadorTests
     Public Sub Inicializa_DescargaDescomprimeYArrancaLaApp()
         Dim Publicado As String = CarpetaNueva()
         Empaqueta(Path.Combine(Publicado, "uaapp.dlls"))
+        File.Copy(Path.Combine(Salida, "Ionic.Zip.dll"), Path.Combine(Publicado, "Ionic.Zip.dll"))
         Dim Puerto As Integer
         Dim Instalacion As String
         Using Publica As Process = Servidor("python3", "-m http.server {0} --bind 127.0.0.1", Publicado, Puerto)
+            ' Without the zip library it downloads it and starts again with the same command.
             Instalacion = Instala("http://127.0.0.1:" & Puerto)
+            File.Delete(Path.Combine(Instalacion, "Ionic.Zip.dll"))
             Corre(Instalacion, "Actualizador.exe", "inicializa|App")
+            Assert.True(Espera(Function() File.Exists(Path.Combine(Instalacion, "App.exe.iniciado"))))
             Publica.Kill()
         End Using
-        Assert.True(Espera(Function() File.Exists(Path.Combine(Instalacion, "App.exe.iniciado"))))
+        Assert.True(File.Exists(Path.Combine(Instalacion, "Ionic.Zip.dll")))
         Assert.Equal("version 2", File.ReadAllText(Path.Combine(Instalacion, "datos.txt")))
 
         File.Delete(Path.Combine(Instalacion, "App.exe.iniciado"))
@@ -93,6 +97,29 @@ Public Class ActualizadorTests
         Corre(Instalacion, "Actualizador.exe", "actualiza|App")
         Assert.True(Espera(Function() File.Exists(Path.Combine(Instalacion, "App.exe.iniciado"))))
         Assert.Equal("version 2", File.ReadAllText(Path.Combine(Instalacion, "datos.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub Actualiza_SinPaqueteLoDice()
+        Dim Instalacion As String = Instala("")
+        File.Copy(Path.Combine(Salida, Prueba), Path.Combine(Instalacion, Prueba))
+        Assert.Contains("uaapp.zip", Corre(Instalacion, Prueba, NameOf(ActualizaSinPaquete)).Value)
+    End Sub
+
+    ''' <summary>FORM_Espere with "actualiza|App" and no package; this prints the message it shows.</summary>
+    Public Shared Sub ActualizaSinPaquete()
+        Dim Espere As New FORM_Espere
+        GetType(FORM_Espere).GetField("Comandos", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(Espere, "actualiza|App")
+        Dim Reloj As New Timer With {.Interval = 100}
+        AddHandler Reloj.Tick, Sub()
+                                   Dim Caja As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
+                                   If Caja Is Nothing Then Return
+                                   Reloj.Stop()
+                                   Console.WriteLine(Caja.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Caja))
+                                   Caja.Close()
+                               End Sub
+        Reloj.Start()
+        Application.Run(Espere)
     End Sub
 
     <Fact>
