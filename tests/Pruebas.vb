@@ -96,6 +96,18 @@ Module Pruebas
         Return Servidor("mono", "SqlServer.exe {0} sa Clave123 " & CarpetaNueva(), Salida, Puerto)
     End Function
 
+    ''' <summary>Prints the text of each message box as it opens, and closes it.</summary>
+    Sub CierraMensajes()
+        Dim Reloj As New Windows.Forms.Timer With {.Interval = 100}
+        AddHandler Reloj.Tick, Sub()
+                                   For Each Caja As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToArray()
+                                       Console.WriteLine(Caja.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Caja))
+                                       Caja.Close()
+                                   Next
+                               End Sub
+        Reloj.Start()
+    End Sub
+
     ''' <summary>Acts on a form of the type as soon as it opens, e.g. a dialog shown with ShowDialog.</summary>
     Sub AlAbrir(Of T As Windows.Forms.Form)(ByVal Accion As Action(Of T))
         Dim Reloj As New Windows.Forms.Timer With {.Interval = 100}

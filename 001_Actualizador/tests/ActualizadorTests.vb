@@ -110,15 +110,7 @@ Public Class ActualizadorTests
     Public Shared Sub ActualizaSinPaquete()
         Dim Espere As New FORM_Espere
         GetType(FORM_Espere).GetField("Comandos", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(Espere, "actualiza|App")
-        Dim Reloj As New Timer With {.Interval = 100}
-        AddHandler Reloj.Tick, Sub()
-                                   Dim Caja As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
-                                   If Caja Is Nothing Then Return
-                                   Reloj.Stop()
-                                   Console.WriteLine(Caja.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Caja))
-                                   Caja.Close()
-                               End Sub
-        Reloj.Start()
+        CierraMensajes()
         Application.Run(Espere)
     End Sub
 

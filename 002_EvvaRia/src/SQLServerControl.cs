@@ -899,7 +899,6 @@ namespace EvvaRia
             {
                 string SQL = "UPDATE " + Tabla + " SET ";
                 string CamposSQL = "";
-                DataSet dsTemp = new DataSet();
                 for (int i = 0; i < Campos.Count(); i++)
                 {
                     if (Tipo[i].ToUpper().StartsWith("INT"))
@@ -922,10 +921,10 @@ namespace EvvaRia
                 CamposSQL = CamposSQL + " WHERE " + Llave;
 
                 SQL = SQL + CamposSQL;
-                dsTemp = EjecutaQuery(SQL);
-                if (dsTemp == null)
+                // The update counts only when the key finds its row.
+                if (!EjecutaScript(SQL))
                     return false;
-                return true;
+                return FilasAfectadas > 0;
             }
             catch (Exception ex)
             {

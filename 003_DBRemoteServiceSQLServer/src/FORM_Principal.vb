@@ -128,7 +128,10 @@ Public Class FORM_Principal
                             If Not DtConsultaRegistro Is Nothing Then
                                 UltimoIdRegRemote = InsertarSQLServerRemote(AppIdLocal, UserLocal, DtConsultaRegistro, TablasLocalesXml(TablaLocal))
 
-                                ActualizaRemoteIdLocal(AppIdLocal, UserLocal, UltimoIdRegRemote, TablasLocalesXml(TablaLocal), IdDbLocalLocal, TipoDB, 1)
+                                ' A failed insert (0) leaves the local row pending, as in Inserts.
+                                If UltimoIdRegRemote <> 0 Then
+                                    ActualizaRemoteIdLocal(AppIdLocal, UserLocal, UltimoIdRegRemote, TablasLocalesXml(TablaLocal), IdDbLocalLocal, TipoDB, 1)
+                                End If
                             End If
                             End
                         Case "UPDATE"

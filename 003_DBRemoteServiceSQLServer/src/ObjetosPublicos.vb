@@ -267,7 +267,12 @@ Module ObjetosPublicos
                     Try
                         DtConsultaRegistro.Rows(0)(qy) = ""
                     Catch ex As Exception
-                        DtConsultaRegistro.Rows(0)(qy) = 0
+                        ' A column that takes neither, such as a date, stays null and is skipped
+                        ' below.
+                        Try
+                            DtConsultaRegistro.Rows(0)(qy) = 0
+                        Catch ex2 As Exception
+                        End Try
                     End Try
                 End If
                 Try
@@ -355,7 +360,10 @@ Module ObjetosPublicos
                     Try
                         DtConsultaRegistro.Rows(0)(qy) = ""
                     Catch ex As Exception
-                        DtConsultaRegistro.Rows(0)(qy) = 0
+                        Try
+                            DtConsultaRegistro.Rows(0)(qy) = 0
+                        Catch ex2 As Exception
+                        End Try
                     End Try
                 End If
                 Try
@@ -373,6 +381,8 @@ Module ObjetosPublicos
         Dim Rt As Boolean = Ct.Update(CadenaConexionDBSQLServer, RegUpdate)
         If Rt = False Then
             MsgBox("No se actualizo el registro en SQLServer")
+            ' The local row keeps its status, so a later pass sends the change again.
+            Exit Sub
         End If
         Dim RegUpdate2 As DbControlEBS.CreateTablesEBS.RegistroUpdate
         ' The local row is keyed separately by its own RowId so that its status can be set after

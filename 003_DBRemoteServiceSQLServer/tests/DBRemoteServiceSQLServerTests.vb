@@ -167,6 +167,41 @@ Public Class DBRemoteServiceSQLServerTests
         Assert.Equal(3, CInt(Filas(Ruta, "SELECT EstatusSystem FROM USUARIO").Single()(0)))
     End Sub
 
+    ''' <summary>Runs a command line in this process, as the program's form does, with its message boxes printed and closed.</summary>
+    Public Shared Sub Ordena(ByVal Linea As String)
+        CierraMensajes()
+        Application.Run(New FORM_Principal With {.Comando = Linea})
+    End Sub
+
+    <Fact>
+    Public Sub Update_SinFilaEnElServidorQuedaPendiente()
+        RemotaConRegistros("Sucursal7", "otro")
+        Dim Ruta As String = Local("ana")
+        Filas(Ruta, "UPDATE USUARIO SET EstatusSystem=2, RemoteId='5'")
+        Assert.Contains("No se actualizo el registro en SQLServer", Corre(Salida, Prueba, NameOf(Ordena), "UPDATE|" & Ruta & "|" & Xml & "|USUARIO|1|Sucursal7|Tickets|luis|5").Value)
+        Assert.Equal(2, CInt(Filas(Ruta, "SELECT EstatusSystem FROM USUARIO").Single()(0)))
+    End Sub
+
+    <Fact>
+    Public Sub InsertaYUpdate_UnaFechaNulaNoDetieneLaCopia()
+        Dim Script As String = Path.Combine(CarpetaNueva(), "NOTAS.xml")
+        File.WriteAllText(Script, "<Tablas><Tabla Nombre=""NOTA""><Campo Nombre=""FECHA"" Tipo=""DATE""/><Campo Nombre=""TEXTO"" Tipo=""TEXT(50)""/></Tabla></Tablas>")
+        Dim Notas As New TablesEBS
+        Notas.CargaScriptXml(Script)
+        Dim Ruta As String = Path.Combine(CarpetaNueva(), "notas.ebsdb")
+        Dim Alta As New CreateTablesEBS("Tickets", "ana")
+        Alta.CrearTablas(Ruta, Notas)
+        Dim Registro As New CreateTablesEBS.Registro(Notas("NOTA"))
+        Registro("TEXTO") = "hola"
+        Alta.Insert(Registro, Ruta, "", "")
+
+        Comando("INSERTA|" & Ruta & "|" & Script & "|NOTA|1|Sucursal8|Tickets|ana|0")
+        Assert.Equal({DBNull.Value, "hola"}, Remoto("Sucursal8").EjecutaQuery("SELECT FECHA, TEXTO FROM NOTA").Tables(0).Rows(0).ItemArray)
+        Filas(Ruta, "UPDATE NOTA SET TEXTO='adios', EstatusSystem=2")
+        Comando("UPDATE|" & Ruta & "|" & Script & "|NOTA|1|Sucursal8|Tickets|ana|1")
+        Assert.Equal("adios", Remoto("Sucursal8").EjecutaQuery("SELECT TEXTO FROM NOTA").Tables(0).Rows(0)(0))
+    End Sub
+
     <Fact>
     Public Sub Sincroniza_EnviaTodoLoPendiente()
         RemotaConRegistros("Sucursal3", "r1", "r2")
