@@ -92,13 +92,14 @@ namespace FTPControl
         //Uploads file to FTP server
         public bool UploadFile(string LocalFilePath, string FtpSourceFilePath)
         {
+            Stream ftpStream = null;
             try
             {
                 //Get the object used to communicate with the server.
                 FtpWebRequest ftpRequest = GetRequest("STOR", ServerName + FtpSourceFilePath);
 
                 //Get request stream
-                Stream ftpStream = ftpRequest.GetRequestStream();
+                ftpStream = ftpRequest.GetRequestStream();
 
                 //Read the content of the file and write it to the stream
                 byte[] buffer = System.IO.File.ReadAllBytes(LocalFilePath);
@@ -117,25 +118,33 @@ namespace FTPControl
                 ErrorMessage = ex.Message;
                 return false;
             }
+            finally
+            {
+                // On an error too, the request stream and its connection are closed.
+                if (ftpStream != null)
+                    ftpStream.Close();
+            }
         }
 
         //Downloads file
         public bool DownloadFile(string FtpSourceFilePath, string LocalDestinationPath)
         {
+            FtpWebResponse response = null;
+            FileStream fs = null;
             try
             {
                 //Set request
                 FtpWebRequest request = GetRequest("RETR", ServerName + FtpSourceFilePath);
 
                 //Set response and response stream
-                FtpWebResponse response = (FtpWebResponse)request.GetResponse();
+                response = (FtpWebResponse)request.GetResponse();
                 Stream responseStream = response.GetResponseStream();
 
                 //Create buffer and destination file
                 byte[] buffer = new byte[2048];
                 // FileMode.Create truncates an existing local file, so a failed transfer can leave
                 // a partial or empty file behind.
-                FileStream fs = new FileStream(LocalDestinationPath, FileMode.Create);
+                fs = new FileStream(LocalDestinationPath, FileMode.Create);
 
                 //Loop through the response stream reading data into the 
                 //file stream and then into the buffer
@@ -157,6 +166,14 @@ namespace FTPControl
             {
                 ErrorMessage = ex.Message;
                 return false;
+            }
+            finally
+            {
+                // On an error too, the local file and the response are closed.
+                if (fs != null)
+                    fs.Close();
+                if (response != null)
+                    response.Close();
             }
         }
 
@@ -307,16 +324,17 @@ namespace FTPControl
         //Upload content to file
         public bool UploadFileContent(string FtpSourceFilePath, string FileContent)
         {
+            Stream ftpStream = null;
             try
             {
                 //Get the object used to communicate with the server.
                 FtpWebRequest ftpRequest = GetRequest("STOR", ServerName + FtpSourceFilePath);
 
                 //Get request stream
-                Stream ftpStream = ftpRequest.GetRequestStream();
+                ftpStream = ftpRequest.GetRequestStream();
 
-                //Convert the content to bytes and write it to the stream
-                byte[] buffer = Encoding.ASCII.GetBytes(string.Concat(new string[] { FileContent }));
+                //Convert the content to UTF-8 bytes, as ReadContentFile reads them, and write them to the stream
+                byte[] buffer = Encoding.UTF8.GetBytes(string.Concat(new string[] { FileContent }));
                 ftpStream.Write(buffer, 0, buffer.Length);
 
                 //Close streams
@@ -328,6 +346,11 @@ namespace FTPControl
                 ErrorMessage = ex.Message;
                 return false;
             }
+            finally
+            {
+                if (ftpStream != null)
+                    ftpStream.Close();
+            }
         }
 
         //Gets list of directory in current path
@@ -335,6 +358,7 @@ namespace FTPControl
         {
             //Set list
             List<string> DirList = new List<string>();
+            FtpWebResponse response = null;
 
             try
             {
@@ -342,7 +366,7 @@ namespace FTPControl
                 FtpWebRequest request = GetRequest("LIST", ServerName + CurrentDirectory);
 
                 //Set response and response stream
-                FtpWebResponse response = (FtpWebResponse)request.GetResponse();
+                response = (FtpWebResponse)request.GetResponse();
                 Stream responseStream = response.GetResponseStream();
 
                 //Read stream
@@ -388,6 +412,12 @@ namespace FTPControl
                 // only in ErrorMessage.
                 ErrorMessage = ex.Message;
             }
+            finally
+            {
+                // On an error too, the response and its reader are closed.
+                if (response != null)
+                    response.Close();
+            }
 
             return DirList;
         }
@@ -397,6 +427,7 @@ namespace FTPControl
         {
             //Set list
             List<string> FileList = new List<string>();
+            FtpWebResponse response = null;
 
             try
             {
@@ -404,7 +435,7 @@ namespace FTPControl
                 FtpWebRequest request = GetRequest("NLST", ServerName + CurrentDirectory);
 
                 //Set response and response stream
-                FtpWebResponse response = (FtpWebResponse)request.GetResponse();
+                response = (FtpWebResponse)request.GetResponse();
                 Stream responseStream = response.GetResponseStream();
 
                 //Read stream
@@ -435,6 +466,11 @@ namespace FTPControl
             {
                 ErrorMessage = ex.Message;
             }
+            finally
+            {
+                if (response != null)
+                    response.Close();
+            }
             // The result may be partial or empty after an error, and callers cannot tell this from
             // an empty folder except through ErrorMessage.
             return FileList;
@@ -449,15 +485,13 @@ namespace FTPControl
                 //Set request
                 FtpWebRequest request = GetRequest("RETR", ServerName + FtpSourceFilePath);
 
-                //Set response and response stream
-                FtpWebResponse response = (FtpWebResponse)request.GetResponse();
-                Stream responseStream = response.GetResponseStream();
-
+                //Set response and response stream, closed once read
+                using (FtpWebResponse response = (FtpWebResponse)request.GetResponse())
+                using (Stream responseStream = response.GetResponseStream())
                 //Set reader
-                TextReader reader = new StreamReader(responseStream);
-
-                //Read file content
-                content = reader.ReadToEnd();
+                using (TextReader reader = new StreamReader(responseStream))
+                    //Read file content
+                    content = reader.ReadToEnd();
             }
             catch (Exception ex)
             {

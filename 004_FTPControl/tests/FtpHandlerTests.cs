@@ -67,7 +67,7 @@ public class FtpHandlerTests : IDisposable
         File.WriteAllText(local, "contenido uno");
 
         Assert.True(ftp.UploadFile(local, "/uno.txt"));
-        Assert.True(ftp.UploadFileContent("/dos.txt", "hola"));
+        Assert.True(ftp.UploadFileContent("/dos.txt", "hola, canción"));
         Assert.True(ftp.MakeDir("/sub"));
         Assert.False(ftp.MakeDir("/sub"));
         Assert.Equal(new[] { "dos.txt", "uno.txt" }, ftp.GetFilesList("/").OrderBy(f => f));
@@ -80,7 +80,7 @@ public class FtpHandlerTests : IDisposable
 
         Assert.True(ftp.RenameFile("/dos.txt", "tres.txt"));
         Assert.False(ftp.FileExist("/", "dos.txt"));
-        Assert.Equal("hola", File.ReadAllText(Path.Combine(Raiz, "tres.txt")));
+        Assert.Equal("hola, canción", File.ReadAllText(Path.Combine(Raiz, "tres.txt")));
 
         string bajado = Path.Combine(Carpeta(), "bajado.txt");
         Assert.True(ftp.DownloadFile("/uno.txt", bajado));
