@@ -61,7 +61,8 @@ Public Class FORM_Principal
         ' Both timers keep ticking while this dialog is open.
         FormNuevo.ShowDialog()
 
-        ' An empty filter text is passed here, whatever the textbox still holds.
+        ' The filter is cleared, so the list shows every ticket, the new one among them.
+        TEXTBOX_Filtro.Text = ""
         Call LoadTickets(COMBO_CampoFiltro.Text, "")
 
         DATAGRID_Solicitudes.DataSource = ConsultaTickets
