@@ -213,6 +213,8 @@ namespace EvvaRia
             if (!Access_TablaExiste(Conexion, Tabla))
                 return false;
 
+            // The caller's values stay as given.
+            Valores = (string[])Valores.Clone();
             try
             {
                 String Comandos = "INSERT INTO " + Tabla + "(";
@@ -284,6 +286,7 @@ namespace EvvaRia
             if (!Access_TablaExiste(Conexion, Tabla))
                 return false;
 
+            Valores = (string[])Valores.Clone();
             try
             {
                 String Comandos = "UPDATE " + Tabla + " SET ";
@@ -359,7 +362,7 @@ namespace EvvaRia
                     ValorLlave = "?";
                 }
                 else if (TipoLlave == "DATE")
-                    ValorLlave = ValorLlave;
+                    ValorLlave = "'" + (ValorLlave ?? "").Replace("'", "''").Replace("p. m.", "pm").Replace("a. m.", "am") + "'";
                 else
                     ValorLlave = "'" + (ValorLlave ?? "").Replace("'", "''") + "'";
 

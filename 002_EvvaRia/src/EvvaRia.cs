@@ -200,9 +200,11 @@ namespace EvvaRia
         {
             try
             {
-                FORM_Login fLogin = new FORM_Login(appId, rutaData, rutaDataTemplate);
-                fLogin.ShowDialog();
-                return fLogin.UsuarioPublico;
+                using (FORM_Login fLogin = new FORM_Login(appId, rutaData, rutaDataTemplate))
+                {
+                    fLogin.ShowDialog();
+                    return fLogin.UsuarioPublico;
+                }
             }
             catch { }
 

@@ -183,6 +183,7 @@ namespace EvvaRia
         #region "SQL"
         public bool EjecutaScript(string ScriptSQL)
         {
+            bool ConectarSW = !this.Conectado;
             try
             {
                 if (Transaccion)
@@ -193,7 +194,6 @@ namespace EvvaRia
                 {
                     cm = new SqlCommand(ScriptSQL, conn);
                 }
-                bool ConectarSW = !this.Conectado;
                 if (ConectarSW)
                     this.Conectar();
                 
@@ -204,6 +204,9 @@ namespace EvvaRia
             }
             catch (Exception ex)
             {
+                // A connection opened here is closed on an error too.
+                if (ConectarSW && this.Conectado)
+                    this.Desconectar();
                 this.Error = true;
                 this.MensajeError = ex.Message;
                 this.MensajeStackTrace = ex.StackTrace;
@@ -250,13 +253,13 @@ namespace EvvaRia
         }
         public DataSet EjecutaQuery(string ScriptSQL)
         {
+            bool ConectarSW = !this.Conectado;
             try
             {
                 // Access type names become SQL Server's; quoted text and other words stay as they are.
                 ScriptSQL = Regex.Replace(ScriptSQL, @"'[^']*'|\b(AUTOINCREMENT|DOUBLE|DATE)\b", m => m.Value == "AUTOINCREMENT" ? "INT" : m.Value == "DOUBLE" ? "FLOAT" : m.Value == "DATE" ? "DATETIME" : m.Value);
                 DataSet ds = new DataSet();
 
-                bool ConectarSW = !this.Conectado;
                 if (ConectarSW)
                     this.Conectar();
 
@@ -272,6 +275,8 @@ namespace EvvaRia
             }
             catch (Exception ex)
             {
+                if (ConectarSW && this.Conectado)
+                    this.Desconectar();
                 this.Error = true;
                 this.MensajeError = ex.Message;
                 this.MensajeStackTrace = ex.StackTrace;
@@ -651,6 +656,7 @@ namespace EvvaRia
         #region "Procedimientos Almacenados"
         public SqlParameterCollection EjecutaProcedimientoAlmacenado(string Sp, SqlParameterCollection SpParameters)
         {
+            bool ConectarSW = !this.Conectado;
             try
             {
                 SqlCommand cmd = new SqlCommand();
@@ -663,7 +669,6 @@ namespace EvvaRia
                 cmd.Connection = conn;
                 if (Transaccion)
                     cmd.Transaction = SQLTransaccion;
-                bool ConectarSW = !this.Conectado;
                 if (ConectarSW)
                     this.Conectar();
 
@@ -678,6 +683,8 @@ namespace EvvaRia
             }
             catch (Exception ex)
             {
+                if (ConectarSW && this.Conectado)
+                    this.Desconectar();
                 this.Error = true;
                 this.MensajeError = ex.Message;
                 this.MensajeStackTrace = ex.StackTrace;
@@ -810,6 +817,7 @@ namespace EvvaRia
         {
             if (!TablaExiste(Tabla))
                 return false;
+            Valores = (object[])Valores.Clone();
             try
             {
                 string SQL = "INSERT INTO " + Tabla + "(";
@@ -826,8 +834,9 @@ namespace EvvaRia
                     }
                     else if (Tipo[i].ToUpper().StartsWith("DATE"))
                     {
+                        // A value that is not a date fails the insert.
                         try { Valores[i] = "'" + FechaSQLServer(Convert.ToDateTime(Valores[i])) + "'"; }
-                        catch { }
+                        catch { return false; }
                     }
                     else
                         Valores[i] = "'" + Convert.ToString(Valores[i]).Replace("'", "''") + "'";
@@ -895,6 +904,7 @@ namespace EvvaRia
                 return false;
             if (!TablaExiste(Tabla))
                 return false;
+            Valores = (object[])Valores.Clone();
             try
             {
                 string SQL = "UPDATE " + Tabla + " SET ";
