@@ -62,7 +62,7 @@ namespace EvvaRia
             if (camposInvisibles != null)
             {
                 // A null list keeps every column visible.
-                CamposInvisibles = camposInvisibles.Split(Convert.ToChar(","));
+                CamposInvisibles = camposInvisibles.Split(',');
             }
             // Marks the table source; Load sets "Dt" again before any search reads it.
             TipoConsulta = "DT";            
@@ -80,7 +80,7 @@ namespace EvvaRia
             ColumnDefault = columnDefault;
             if (camposInvisibles != null)
             {
-                CamposInvisibles = camposInvisibles.Split(Convert.ToChar(","));
+                CamposInvisibles = camposInvisibles.Split(',');
             }
             if (formatoDataGirdViewColumn != null)
             {
@@ -351,8 +351,7 @@ namespace EvvaRia
         {
             switch (e.KeyValue)
             {
-                // Enter key.
-                case 13:
+                case (int)Keys.Enter:
 
                     try
                     {
@@ -365,12 +364,10 @@ namespace EvvaRia
                     };
                     break;
 
-                // Delete key.
-                case 46:
+                case (int)Keys.Delete:
                     LimpiarValores();
                     break;
-                // Escape key.
-                case 27:
+                case (int)Keys.Escape:
                     Close();
                     break;
             }
@@ -400,9 +397,9 @@ namespace EvvaRia
                     }
                     Close();
                 }
-                catch (Exception errr)
+                catch (Exception ex)
                 {
-                    MessageBox.Show(errr.Message);
+                    MessageBox.Show(ex.Message);
                 }
             }
             else
@@ -457,7 +454,7 @@ namespace EvvaRia
         {
             switch (e.KeyValue)
             {
-                case 13:
+                case (int)Keys.Enter:
                     try
                     {
                         AplicarReg();
@@ -466,10 +463,10 @@ namespace EvvaRia
                     {
                     };
                     break;
-                case 46:
+                case (int)Keys.Delete:
                     LimpiarValores();
                     break;
-                case 27:
+                case (int)Keys.Escape:
                     Close();
                     break;
             }
