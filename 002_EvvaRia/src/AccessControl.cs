@@ -209,7 +209,6 @@ namespace EvvaRia
 
         public Boolean Access_InsertInTabla(string Conexion, string Tabla, string[] Campos, string[] Tipo, string[] Valores)
         {
-            DataTable TablaConsulta;
             if (!Access_TablaExiste(Conexion, Tabla))
                 return false;
 
@@ -543,7 +542,6 @@ namespace EvvaRia
 
             if (Access_ConexionAbierta)
             {
-                DataTable SchemaTable;
                 System.Collections.ArrayList UserTables = new System.Collections.ArrayList();
 
                 DataTable SchemaTables = DBconect.GetSchema("Tables", new string[4] { null, null, null, "Table" });

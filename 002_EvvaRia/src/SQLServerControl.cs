@@ -233,7 +233,7 @@ namespace EvvaRia
                     {
                         if (EjecutaScript(Sentencias[cnt]) == false)
                         {
-                            LogErroresTemp = LogErroresTemp + Convert.ToChar(13) + Convert.ToChar(10) + "-------------------" + Convert.ToChar(13) + Convert.ToChar(10) + MensajeError + Convert.ToChar(13) + Convert.ToChar(10) + MensajeStackTrace;
+                            LogErroresTemp = LogErroresTemp + "\r\n-------------------\r\n" + MensajeError + "\r\n" + MensajeStackTrace;
                         }
                     }
                 }
@@ -522,11 +522,10 @@ namespace EvvaRia
         }
         public bool TablaExiste(string Tabla)
         {
-            DataTable dt = new DataTable();
             bool Existe = false;
             int col = 0;
 
-            dt = ListaTablas();
+            DataTable dt = ListaTablas();
             if (dt.Rows.Count < 1)
                 return false;
 
@@ -614,7 +613,6 @@ namespace EvvaRia
         public bool BorrarTabla(string Tabla)
         {
             string Script = "DROP TABLE " + Tabla ;
-            DataTable dt = new DataTable();
             try
             {
                 if (EjecutaQuery(Script) == null) return false;
@@ -636,7 +634,6 @@ namespace EvvaRia
         {
             try
             {
-                DataTable dt = new DataTable();
                 if (EjecutaQuery("ALTER TABLE " + Tabla + " ADD " + CampoName + " " + TipoDato) == null) return false;
                 return true;
             }
@@ -871,7 +868,6 @@ namespace EvvaRia
             string Hora = ConvertNumTo2Dig(FechaDataTime.Hour);
             string Minuto = ConvertNumTo2Dig(FechaDataTime.Minute);
             string Segundo = ConvertNumTo2Dig(FechaDataTime.Second);
-            string Milesimas = ConvertNumTo2Dig(FechaDataTime.Millisecond);
 
             return Anio + "-" + Mes + "-" + Dia + "T" + Hora + ":" + Minuto + ":" + Segundo;
         }
