@@ -310,8 +310,7 @@ namespace EvvaRia
             {
                 AccessControl acceso = new AccessControl();
                 ConUserDB = acceso.Access_Conexion(RutaDB, "", "");
-                DataTable dt = new DataTable();
-                dt = acceso.Access_QueryExe(ConUserDB, QueryUser);
+                DataTable dt = acceso.Access_QueryExe(ConUserDB, QueryUser);
 
                 if (dt.Rows.Count > 0)
                 {
@@ -370,7 +369,6 @@ namespace EvvaRia
                 {
                     Array.Resize(ref Users, Users.Length + 1);
                 }
-                Users[Users.Length - 1] = new Usuario();
                 Users[Users.Length - 1] = usuario;
                 return true;
             }
@@ -434,7 +432,7 @@ namespace EvvaRia
             return Id;
         }
 
-public int ApplicationId(string ApplicationNameId)
+        public int ApplicationId(string ApplicationNameId)
         {
             try
             {
@@ -506,7 +504,7 @@ public int ApplicationId(string ApplicationNameId)
             return Id;
         }
 
-public int RolId(int IdPermisos, string RolName)
+        public int RolId(int IdPermisos, string RolName)
         {
             try
             {
@@ -723,7 +721,6 @@ public int RolId(int IdPermisos, string RolName)
                 {
                     Array.Resize(ref Persons, Persons.Length + 1);
                 }
-                Persons[Persons.Length - 1] = new PersonaEBS();
                 Persons[Persons.Length - 1] = Persona;
                 return true;
             }
@@ -743,7 +740,6 @@ public int RolId(int IdPermisos, string RolName)
                 {
                     Array.Resize(ref Credenciales, Credenciales.Length + 1);
                 }
-                Credenciales[Credenciales.Length - 1] = new CredencialPersonaEBS();
                 Credenciales[Credenciales.Length - 1] = Credencial;
                 return true;
             }
@@ -1249,8 +1245,7 @@ public int RolId(int IdPermisos, string RolName)
             {
                 AccessControl acceso = new AccessControl();
                 ConUserDB = acceso.Access_Conexion(RutaDB, "", "");
-                DataTable dt = new DataTable();
-                dt = acceso.Access_QueryExe(ConUserDB, QueryTipoPersona);
+                DataTable dt = acceso.Access_QueryExe(ConUserDB, QueryTipoPersona);
 
                 if (dt.Rows.Count > 0)
                 {
@@ -1281,8 +1276,7 @@ public int RolId(int IdPermisos, string RolName)
             {
                 AccessControl acceso = new AccessControl();
                 ConUserDB = acceso.Access_Conexion(RutaDB, "", "");
-                DataTable dt = new DataTable();
-                dt = acceso.Access_QueryExe(ConUserDB, QueryTipoGrupo);
+                DataTable dt = acceso.Access_QueryExe(ConUserDB, QueryTipoGrupo);
 
                 if (dt.Rows.Count > 0)
                 {
@@ -1312,8 +1306,7 @@ public int RolId(int IdPermisos, string RolName)
             {
                 AccessControl acceso = new AccessControl();
                 ConUserDB = acceso.Access_Conexion(RutaDB, "", "");
-                DataTable dt = new DataTable();
-                dt = acceso.Access_QueryExe(ConUserDB, QueryGrupoPersona);
+                DataTable dt = acceso.Access_QueryExe(ConUserDB, QueryGrupoPersona);
 
                 if (dt.Rows.Count > 0)
                 {
@@ -1341,15 +1334,13 @@ public int RolId(int IdPermisos, string RolName)
             {
                 AccessControl acceso = new AccessControl();
                 ConUserDB = acceso.Access_Conexion(RutaDB, "", "");
-                DataTable dt = new DataTable();
-                dt = acceso.Access_QueryExe(ConUserDB, QueryPersona);
+                DataTable dt = acceso.Access_QueryExe(ConUserDB, QueryPersona);
 
                 if (dt.Rows.Count > 0)
                 {
                     PersonaEBS Persona;
                     for (int i = 0; i < dt.Rows.Count; i++)
                     {
-                        Persona = new PersonaEBS();
                         Persona = ConsultaPersona(Convert.ToString(dt.Rows[i]["RowId"]).Trim());
                         AgregaPersona(Persona);
                     }
@@ -1370,8 +1361,7 @@ public int RolId(int IdPermisos, string RolName)
             {
                 AccessControl acceso = new AccessControl();
                 ConUserDB = acceso.Access_Conexion(RutaDB, "", "");
-                DataTable dt = new DataTable();
-                dt = acceso.Access_QueryExe(ConUserDB, QueryCredencialPersona);
+                DataTable dt = acceso.Access_QueryExe(ConUserDB, QueryCredencialPersona);
 
                 if (dt.Rows.Count > 0)
                 {

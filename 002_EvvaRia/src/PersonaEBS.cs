@@ -54,9 +54,7 @@ namespace EvvaRia
                     else
                         Array.Resize(ref Nombre, Nombre.Length + 1);
 
-                    Nombre[Nombre.Length - 1] = new NombrePersonaEBS();
-                    // This overwrites the instance created on the line above, so the stored
-                    // element is the caller's object itself and may be null.
+                    // The stored element is the caller's object itself and may be null.
                     Nombre[Nombre.Length - 1] = nombre;
 
                     return true;
@@ -74,9 +72,7 @@ namespace EvvaRia
                     else
                         Array.Resize(ref Credencial, Credencial.Length + 1);
 
-                    Credencial[Credencial.Length - 1] = new CredencialPersonaEBS();
-                    // This overwrites the instance created on the line above, so the stored
-                    // element is the caller's object itself and may be null.
+                    // The stored element is the caller's object itself and may be null.
                     Credencial[Credencial.Length - 1] = credencial;
 
                     return true;
