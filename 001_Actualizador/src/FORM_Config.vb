@@ -5,10 +5,10 @@ Public Class FORM_Config
     End Sub
 
     Private Sub BOTON_Aplicar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BOTON_Aplicar.Click
-        ActualizadorCOntrol.HostTest = TEXTBOX_HostTest.Text
-        ActualizadorCOntrol.HostVersion = TEXTBOX_HostVersion.Text
-        ActualizadorCOntrol.HostIonicDll = TEXTBOX_HostIonicDll.Text
-        If ActualizadorCOntrol.WriteAllSettings(FORM_Espere.TEXTBOX_Config.Text) Then
+        ActualizadorControl.HostTest = TEXTBOX_HostTest.Text
+        ActualizadorControl.HostVersion = TEXTBOX_HostVersion.Text
+        ActualizadorControl.HostIonicDll = TEXTBOX_HostIonicDll.Text
+        If ActualizadorControl.WriteAllSettings(FORM_Espere.TEXTBOX_Config.Text) Then
             Shell(System.Windows.Forms.Application.ExecutablePath, AppWinStyle.Hide)
             End
         End If
