@@ -43,13 +43,13 @@ Public Class FORM_Principal
                     End
                 End If
 
-                Dim TipoDB As String = Trim(ComandosArray(1))
+                Dim RutaDBLocal As String = Trim(ComandosArray(1))
                 Dim QueryPath As String = Trim(ComandosArray(2))
                 Dim TablaLocal As String = Trim(ComandosArray(3))
                 ' Val gives 0 for text that is not numeric, so the lookup below then asks for
                 ' RowId=0.
-                Dim IdDbLocalLocal As Integer = Val(ComandosArray(4))
-                Dim RutaDBLocal As String = Trim(ComandosArray(5))
+                Dim IdDbLocal As Integer = Val(ComandosArray(4))
+                Dim NombreDBRemote As String = Trim(ComandosArray(5))
                 Dim AppIdLocal As String = Trim(ComandosArray(6))
                 Dim UserLocal As String = Trim(ComandosArray(7))
                 Dim IdRemoteDb As String = Trim(ComandosArray(8))
@@ -78,7 +78,7 @@ Public Class FORM_Principal
 
                 If Not TablaLocal = "" Then
                     ' Any "]" is removed so the name stays inside the bracket quoting.
-                    DtConsultaRegistro = Ac.Access_QueryExe(Ac.Access_Conexion(TipoDB, "", ""), "SELECT * FROM [" & TablaLocal.Replace("]", "") & "] WHERE RowId=" & IdDbLocalLocal)
+                    DtConsultaRegistro = Ac.Access_QueryExe(Ac.Access_Conexion(RutaDBLocal, "", ""), "SELECT * FROM [" & TablaLocal.Replace("]", "") & "] WHERE RowId=" & IdDbLocal)
                 Else
                     DtConsultaRegistro = Nothing
                 End If
@@ -93,25 +93,24 @@ Public Class FORM_Principal
 
                 '*********** CREAR BASE DE DATOS INTERNA SI NO EXISTE ***********************************************************************
                 Dim CrearTablas As New EvvaRia.DbControlEBS.CreateTablesEBS(AppId, "Admin")
-                Dim BaseCreada As Boolean
 
 
-                If Not ExisteDB(RutaDBLocal) Then
+                If Not ExisteDB(NombreDBRemote) Then
                     ' Here "]" is doubled instead, which is how T-SQL escapes it inside brackets.
-                    SQLServerCtrl.EjecutaQuery("CREATE DATABASE [" & RutaDBLocal.Replace("]", "]]") & "]")
+                    SQLServerCtrl.EjecutaQuery("CREATE DATABASE [" & NombreDBRemote.Replace("]", "]]") & "]")
 
                     ' The connection string is switched to the target database before CrearTablas
                     ' runs. Tables are created whether or not the database already existed.
-                    GeneraCadenaConexion(RutaDBLocal)
+                    GeneraCadenaConexion(NombreDBRemote)
 
                     If EsTablaCore = True Then
-                        BaseCreada = CrearTablas.CrearTablas(CadenaConexionDBSQLServer, TablasLocalesXml)
+                        CrearTablas.CrearTablas(CadenaConexionDBSQLServer, TablasLocalesXml)
                     End If
                 Else
-                    GeneraCadenaConexion(RutaDBLocal)
+                    GeneraCadenaConexion(NombreDBRemote)
 
                     If EsTablaCore = True Then
-                        BaseCreada = CrearTablas.CrearTablas(CadenaConexionDBSQLServer, TablasLocalesXml)
+                        CrearTablas.CrearTablas(CadenaConexionDBSQLServer, TablasLocalesXml)
                     End If
 
                 End If
@@ -130,29 +129,29 @@ Public Class FORM_Principal
 
                                 ' A failed insert (0) leaves the local row pending, as in Inserts.
                                 If UltimoIdRegRemote <> 0 Then
-                                    ActualizaRemoteIdLocal(AppIdLocal, UserLocal, UltimoIdRegRemote, TablasLocalesXml(TablaLocal), IdDbLocalLocal, TipoDB, 1)
+                                    ActualizaRemoteIdLocal(AppIdLocal, UserLocal, UltimoIdRegRemote, TablasLocalesXml(TablaLocal), IdDbLocal, RutaDBLocal, 1)
                                 End If
                             End If
                             End
                         Case "UPDATE"
                             If Not DtConsultaRegistro Is Nothing Then
-                                ActualizarSQLServerRemote(AppIdLocal, UserLocal, DtConsultaRegistro, TablasLocalesXml(TablaLocal), IdRemoteDb, IdDbLocalLocal, TipoDB, 3)
+                                ActualizarSQLServerRemote(AppIdLocal, UserLocal, DtConsultaRegistro, TablasLocalesXml(TablaLocal), IdRemoteDb, IdDbLocal, RutaDBLocal, 3)
                             End If
                             End
                         Case "SINCRONIZA"
-                            CicloLocalToREmote(TablaLocal, DtConsultaRegistro, TipoDB, IdDbLocalLocal, UltimoIdRegRemote, AppIdLocal, UserLocal, IdRemoteDb)
+                            CicloLocalToRemote(TablaLocal, DtConsultaRegistro, RutaDBLocal, IdDbLocal, UltimoIdRegRemote, AppIdLocal, UserLocal, IdRemoteDb)
                             End
                         Case "SINCRONIZA_CONSULTAS"
                             Dim DsConsultas As DataSet
-                            DsConsultas = Consultas(RutaDBLocal, TipoDB, AppIdLocal, UserLocal)
+                            DsConsultas = Consultas(NombreDBRemote, RutaDBLocal, AppIdLocal, UserLocal)
                             Try
                                 ' The old file is deleted before writing. Write errors are
                                 ' swallowed, so the process still ends.
-                                If System.IO.File.Exists(Application.StartupPath & "\Data\" & RutaDBLocal & ".view") = True Then
-                                    System.IO.File.Delete(Application.StartupPath & "\Data\" & RutaDBLocal & ".view")
+                                If System.IO.File.Exists(Application.StartupPath & "\Data\" & NombreDBRemote & ".view") = True Then
+                                    System.IO.File.Delete(Application.StartupPath & "\Data\" & NombreDBRemote & ".view")
                                 End If
 
-                                DsConsultas.WriteXml(Application.StartupPath & "\Data\" & RutaDBLocal & ".view")
+                                DsConsultas.WriteXml(Application.StartupPath & "\Data\" & NombreDBRemote & ".view")
                             Catch ex As Exception
 
                             End Try
@@ -167,11 +166,11 @@ Public Class FORM_Principal
                                 ResultadoQuery = SQLServerCtrl.EjecutaQuery(Query)
                             End If
                             Try
-                                If System.IO.File.Exists(Application.StartupPath & "\Data\" & RutaDBLocal & ".qry") = True Then
-                                    System.IO.File.Delete(Application.StartupPath & "\Data\" & RutaDBLocal & ".qry")
+                                If System.IO.File.Exists(Application.StartupPath & "\Data\" & NombreDBRemote & ".qry") = True Then
+                                    System.IO.File.Delete(Application.StartupPath & "\Data\" & NombreDBRemote & ".qry")
                                 End If
 
-                                ResultadoQuery.WriteXml(Application.StartupPath & "\Data\" & RutaDBLocal & ".qry")
+                                ResultadoQuery.WriteXml(Application.StartupPath & "\Data\" & NombreDBRemote & ".qry")
                             Catch ex As Exception
 
                             End Try
@@ -218,12 +217,11 @@ Public Class FORM_Principal
 
 
     ''' <summary>
-    ''' The caller passes TipoDB as the third argument. For each table that exists remotely, the
-    ''' four passes run in order. A pass returning "Nuez" skips the later passes and starts the
-    ''' round again from Inserts. The loop exits only when all four return something else in the
-    ''' same round.
+    ''' For each table that exists remotely, the four passes run in order. A pass returning "Nuez"
+    ''' skips the later passes and starts the round again from Inserts. The loop exits only when all
+    ''' four return something else in the same round.
     ''' </summary>
-    Sub CicloLocalToREmote(ByVal TablaLocal As String, ByVal DtConsultaRegistro As DataTable, ByVal RutaDBLocal As String, ByVal IdDbLocal As Integer, ByVal UltimoIdRegRemote As Integer, ByVal AppIdLocal As String, ByVal Userlocal As String, ByVal IdRemoteDb As String)
+    Sub CicloLocalToRemote(ByVal TablaLocal As String, ByVal DtConsultaRegistro As DataTable, ByVal RutaDBLocal As String, ByVal IdDbLocal As Integer, ByVal UltimoIdRegRemote As Integer, ByVal AppIdLocal As String, ByVal Userlocal As String, ByVal IdRemoteDb As String)
         SQLServerCtrl.CadenaConeccion = CadenaConexionDBSQLServer
 
         For x As Integer = 0 To TablasLocalesXml.Tablas.Count - 1
@@ -395,7 +393,6 @@ Public Class FORM_Principal
             If PruebaConexion = True Then
 
                 Dim CrearTablas As EvvaRia.DbControlEBS.CreateTablesEBS
-                Dim BaseCreada As Boolean
 
 
                 ' CoreDB gets the USUARIOS.xml tables only when the database is created here. An
@@ -409,7 +406,7 @@ Public Class FORM_Principal
                     CrearTablas = New EvvaRia.DbControlEBS.CreateTablesEBS(AppId, "Admin")
 
                     GeneraCadenaConexion("CoreDB")
-                    BaseCreada = CrearTablas.CrearTablas(CadenaConexionDBSQLServer, Usuarios)
+                    CrearTablas.CrearTablas(CadenaConexionDBSQLServer, Usuarios)
                 End If
             End If
         Catch ex As Exception

@@ -288,7 +288,7 @@ Module ObjetosPublicos
             End If
         End Try
         Dim Ct As DbControlEBS.CreateTablesEBS = New DbControlEBS.CreateTablesEBS(AppIdLocal, Userlocal)
-        Dim Rt As Boolean = Ct.Insert(CadenaConexionDBSQLServer, Reg)
+        Ct.Insert(CadenaConexionDBSQLServer, Reg)
         ' Callers treat 0 as a failed insert.
         Return Ct.UltimoIdReg
     End Function
@@ -348,7 +348,7 @@ Module ObjetosPublicos
         Dim RegUpdate As DbControlEBS.CreateTablesEBS.RegistroUpdate = New DbControlEBS.CreateTablesEBS.RegistroUpdate(TablaLocal, "RowId=" & IdDbLocal)
         RegUpdate("RemoteId") = UltimoIdReg
         RegUpdate("EstatusSystem") = EstatusSystem
-        Dim Ok As Boolean = ActualizaAcDBLocal(RegUpdate, AppIdLocal, Userlocal, TablaLocal, IdDbLocal, RutaDBLocal)
+        ActualizaAcDBLocal(RegUpdate, AppIdLocal, Userlocal, TablaLocal, IdDbLocal, RutaDBLocal)
     End Sub
 
     Public Sub ActualizarSQLServerRemote(AppIdLocal As String, Userlocal As String, DtConsultaRegistro As DataTable, TablaLocal As TablesSqlServerEBS.TableSqlServerEBS, IdRemoteDb As Integer, IdDbLocal As Integer, RutaDBLocal As String, Optional EstatusSystemValue As Integer = 3)
@@ -389,6 +389,6 @@ Module ObjetosPublicos
         ' the server update.
         RegUpdate2 = New DbControlEBS.CreateTablesEBS.RegistroUpdate(TablaLocal, "RowId=" & IdDbLocal)
         RegUpdate2("EstatusSystem") = EstatusSystemValue
-        Dim Ok As Boolean = ActualizaAcDBLocal(RegUpdate2, AppIdLocal, Userlocal, TablaLocal, IdDbLocal, RutaDBLocal)
+        ActualizaAcDBLocal(RegUpdate2, AppIdLocal, Userlocal, TablaLocal, IdDbLocal, RutaDBLocal)
     End Sub
 End Module
