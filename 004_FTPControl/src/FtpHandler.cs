@@ -63,7 +63,7 @@ namespace FTPControl
             try
             {
                 //Set request to do simple ftp listing
-                FtpWebRequest request = GetRequest("NLST", serverName);
+                FtpWebRequest request = GetRequest(WebRequestMethods.Ftp.ListDirectory, serverName);
                 request.Credentials = new NetworkCredential(UserName, Password);
 
                 //Set response and response stream
@@ -96,7 +96,7 @@ namespace FTPControl
             try
             {
                 //Get the object used to communicate with the server.
-                FtpWebRequest ftpRequest = GetRequest("STOR", ServerName + FtpSourceFilePath);
+                FtpWebRequest ftpRequest = GetRequest(WebRequestMethods.Ftp.UploadFile, ServerName + FtpSourceFilePath);
 
                 //Get request stream
                 ftpStream = ftpRequest.GetRequestStream();
@@ -134,7 +134,7 @@ namespace FTPControl
             try
             {
                 //Set request
-                FtpWebRequest request = GetRequest("RETR", ServerName + FtpSourceFilePath);
+                FtpWebRequest request = GetRequest(WebRequestMethods.Ftp.DownloadFile, ServerName + FtpSourceFilePath);
 
                 //Set response and response stream
                 response = (FtpWebResponse)request.GetResponse();
@@ -229,7 +229,7 @@ namespace FTPControl
             try
             {
                 //Set request
-                FtpWebRequest request = GetRequest("DELE", ServerName + FtpSourceFilePath);
+                FtpWebRequest request = GetRequest(WebRequestMethods.Ftp.DeleteFile, ServerName + FtpSourceFilePath);
 
                 //Set response and response stream
                 FtpWebResponse response = (FtpWebResponse)request.GetResponse();
@@ -251,7 +251,7 @@ namespace FTPControl
             try
             {
                 //Set request
-                FtpWebRequest request = GetRequest("MKD", ServerName + Directory);
+                FtpWebRequest request = GetRequest(WebRequestMethods.Ftp.MakeDirectory, ServerName + Directory);
 
                 //Set response and response stream
                 FtpWebResponse response = (FtpWebResponse)request.GetResponse();
@@ -302,7 +302,7 @@ namespace FTPControl
             try
             {
                 //Set request
-                FtpWebRequest request = GetRequest("RENAME", ServerName + OldPath);
+                FtpWebRequest request = GetRequest(WebRequestMethods.Ftp.Rename, ServerName + OldPath);
                 // RenameTo is passed without the server prefix, so NewPath is taken as the
                 // server-side target path.
                 request.RenameTo = NewPath;
@@ -328,13 +328,13 @@ namespace FTPControl
             try
             {
                 //Get the object used to communicate with the server.
-                FtpWebRequest ftpRequest = GetRequest("STOR", ServerName + FtpSourceFilePath);
+                FtpWebRequest ftpRequest = GetRequest(WebRequestMethods.Ftp.UploadFile, ServerName + FtpSourceFilePath);
 
                 //Get request stream
                 ftpStream = ftpRequest.GetRequestStream();
 
                 //Convert the content to UTF-8 bytes, as ReadContentFile reads them, and write them to the stream
-                byte[] buffer = Encoding.UTF8.GetBytes(string.Concat(new string[] { FileContent }));
+                byte[] buffer = Encoding.UTF8.GetBytes(FileContent);
                 ftpStream.Write(buffer, 0, buffer.Length);
 
                 //Close streams
@@ -363,7 +363,7 @@ namespace FTPControl
             try
             {
                 //Set request
-                FtpWebRequest request = GetRequest("LIST", ServerName + CurrentDirectory);
+                FtpWebRequest request = GetRequest(WebRequestMethods.Ftp.ListDirectoryDetails, ServerName + CurrentDirectory);
 
                 //Set response and response stream
                 response = (FtpWebResponse)request.GetResponse();
@@ -432,7 +432,7 @@ namespace FTPControl
             try
             {
                 //Set request
-                FtpWebRequest request = GetRequest("NLST", ServerName + CurrentDirectory);
+                FtpWebRequest request = GetRequest(WebRequestMethods.Ftp.ListDirectory, ServerName + CurrentDirectory);
 
                 //Set response and response stream
                 response = (FtpWebResponse)request.GetResponse();
@@ -483,7 +483,7 @@ namespace FTPControl
             try
             {
                 //Set request
-                FtpWebRequest request = GetRequest("RETR", ServerName + FtpSourceFilePath);
+                FtpWebRequest request = GetRequest(WebRequestMethods.Ftp.DownloadFile, ServerName + FtpSourceFilePath);
 
                 //Set response and response stream, closed once read
                 using (FtpWebResponse response = (FtpWebResponse)request.GetResponse())
