@@ -60,11 +60,10 @@ Module Archivos
     ''' </summary>
     Public Function FileNameExt(ByVal DirFile As String) As String
         Dim Punto As String = ""
-        Dim Respaldo, Letra As String
+        Dim Letra As String
         Dim FName As String = ""
-        Respaldo = ""
 
-        Dim BackSlash, DirTemp As String
+        Dim DirTemp As String
         Dim xj As Integer
         DirTemp = DirectorioHost(DirFile)
 
@@ -102,11 +101,10 @@ Module Archivos
 
     Public Function FileName(ByVal DirFile As String) As String
         Dim Punto As String = ""
-        Dim Respaldo, Letra As String
+        Dim Letra As String
         Dim FName As String = ""
-        Respaldo = ""
 
-        Dim BackSlash, DirTemp As String
+        Dim DirTemp As String
         Dim xj As Integer
         DirTemp = DirectorioHost(DirFile)
 
@@ -139,11 +137,10 @@ Module Archivos
 
     Public Function FileExt(ByVal DirFile As String) As String
         Dim Punto As String = ""
-        Dim Respaldo, Letra As String
+        Dim Letra As String
         Dim FName As String = ""
-        Respaldo = ""
 
-        Dim BackSlash, DirTemp As String
+        Dim DirTemp As String
         Dim xj As Integer
         DirTemp = DirectorioHost(DirFile)
 

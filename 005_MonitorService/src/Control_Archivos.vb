@@ -81,8 +81,6 @@ Module Control_Archivos
         ' The value line "root" after CONFIGURACION tells FileConfig to use configuracion.cfg in
         ' the startup folder.
         txt = "CONFIGURACION" & vbCrLf & "root" & vbCrLf & "END"
-        Dim w As Integer = FreeFile()
-        Dim line2() As String = txt.Split()
         ' This opens in append mode, so every recovery call adds another block to an existing
         ' file.
         Dim lineA As New IO.StreamWriter(Application.StartupPath & "\lortnoc.ctrl", True)
