@@ -31,8 +31,8 @@ Public Class FORM_Principal
     ''' Otherwise the call does nothing. The exe itself is not checked here, so a listed tool may
     ''' lack its exe.
     ''' </summary>
-    Public Sub ActuPictureApp(ByVal AppName As String, ByVal RutaAppPicutre As String, ByVal RutaAppPictureX As String, ByVal RutaAppPictureTool As String)
-        If File.Exists(RutaAppPicutre) = True And File.Exists(RutaAppPictureX) = True And File.Exists(RutaAppPictureTool) = True Then
+    Public Sub ActuPictureApp(ByVal AppName As String, ByVal RutaAppPicture As String, ByVal RutaAppPictureX As String, ByVal RutaAppPictureTool As String)
+        If File.Exists(RutaAppPicture) = True And File.Exists(RutaAppPictureX) = True And File.Exists(RutaAppPictureTool) = True Then
             If AppsPicture Is Nothing Then
                 ReDim AppsPicture(0)
                 ReDim AppsPictureRutaExe(0)
@@ -41,7 +41,7 @@ Public Class FORM_Principal
                 ReDim AppsPictureRutaTxtTool(0)
                 AppsPicture(0) = AppName
                 AppsPictureRutaExe(0) = IO.Path.Combine(Application.StartupPath, AppName & ".exe")
-                AppsPictureRutaPng(0) = RutaAppPicutre
+                AppsPictureRutaPng(0) = RutaAppPicture
                 AppsPictureRutaPngX(0) = RutaAppPictureX
                 AppsPictureRutaTxtTool(0) = RutaAppPictureTool
             Else
@@ -56,7 +56,7 @@ Public Class FORM_Principal
                 ' Count is read after the resize, so Count - 1 is the slot just added.
                 AppsPicture(AppsPicture.Count - 1) = AppName
                 AppsPictureRutaExe(AppsPictureRutaExe.Count - 1) = IO.Path.Combine(Application.StartupPath, AppName & ".exe")
-                AppsPictureRutaPng(AppsPictureRutaPng.Count - 1) = RutaAppPicutre
+                AppsPictureRutaPng(AppsPictureRutaPng.Count - 1) = RutaAppPicture
                 AppsPictureRutaPngX(AppsPictureRutaPngX.Count - 1) = RutaAppPictureX
                 AppsPictureRutaTxtTool(AppsPictureRutaTxtTool.Count - 1) = RutaAppPictureTool
             End If
@@ -320,19 +320,19 @@ Public Class FORM_Principal
 
 #Region "Direccionamientos"
     ''' <summary>
-    ''' Icon N starts the exe at index N - 1, and the handler names do not follow the icon numbers.
+    ''' Icon N starts the exe at index N - 1.
     ''' An icon is clickable only after CargaImagenes has made it visible and enabled, which needs
     ''' that index to exist.
     ''' </summary>
-    Private Sub PICTURE_AppReunion_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PICTURE_App2.Click
+    Private Sub PICTURE_App2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PICTURE_App2.Click
         Shell(AppsPictureRutaExe(1), AppWinStyle.NormalFocus)
     End Sub
 
-    Private Sub PICTURE_Help_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PICTURE_App1.Click
+    Private Sub PICTURE_App1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PICTURE_App1.Click
         Shell(AppsPictureRutaExe(0), AppWinStyle.NormalFocus)
     End Sub
 
-    Private Sub PICTURE_AppActionPlan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PICTURE_App3.Click
+    Private Sub PICTURE_App3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PICTURE_App3.Click
         Shell(AppsPictureRutaExe(2), AppWinStyle.NormalFocus)
     End Sub
 
