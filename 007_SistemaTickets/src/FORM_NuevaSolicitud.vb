@@ -1,5 +1,3 @@
-Imports EvvaRia.DbControlEBS.CreateTablesEBS
-
 Public Class FORM_NuevaSolicitud
     Dim TicketId As Integer = 0
     Private Sub FORM_NuevaSolicitud_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
@@ -17,7 +15,6 @@ Public Class FORM_NuevaSolicitud
 
     Private Sub BOTON_Enviar_Click(sender As System.Object, e As System.EventArgs) Handles BOTON_Enviar.Click
 
-        Dim registro As New Registro(ObjetosPublicos.TablasSistemaTieckets("TICKET_SOPORTE"))
         ' Department and priority are saved as their displayed VALOR text, not a key. The
         ' logged-in user name is passed separately from the editable requester box. Blank fields
         ' are not checked.

@@ -14,7 +14,7 @@ Module ObjetosPublicos
     Public RutaDataTemplate As String = Application.StartupPath & "\DataTemplate"
     Public RutaTickets As String = RutaData & "\TICKETS.ebsdb"
     Public Ac As AccessControl = New AccessControl
-    Public TablasSistemaTieckets As TablesEBS = New TablesEBS
+    Public TablasSistemaTickets As TablesEBS = New TablesEBS
     Public ConsultaTickets As DataTable
     Public ConsultaDepartamentos As DataTable
     Public ConsultaPrioridades As DataTable
@@ -44,14 +44,14 @@ Module ObjetosPublicos
     ''' Crea las tablas que falten en la base local de tickets desde la plantilla, y llena los catálogos vacíos.
     ''' </summary>
     Public Sub ValidaTablas()
-        TablasSistemaTieckets.CargaScriptXml(RutaDataTemplate & "\TICKETS.xml")
+        TablasSistemaTickets.CargaScriptXml(RutaDataTemplate & "\TICKETS.xml")
         Dim Alta As New CreateTablesEBS(AppId, UsuarioPublico.UserName)
-        Alta.CrearTablas(RutaTickets, TablasSistemaTieckets)
+        Alta.CrearTablas(RutaTickets, TablasSistemaTickets)
         For Each Catalogo In {New With {.Tabla = "DEPARTAMENTO", .Valores = {"SISTEMAS", "ADMINISTRACION", "VENTAS", "ALMACEN"}},
                               New With {.Tabla = "PRIORIDAD", .Valores = {"BAJA", "MEDIA", "ALTA"}}}
             If Ac.Access_CountRegistros(Ac.Access_Conexion(RutaTickets), Catalogo.Tabla) = 0 Then
                 For Each Valor As String In Catalogo.Valores
-                    Dim Registro As New CreateTablesEBS.Registro(TablasSistemaTieckets(Catalogo.Tabla))
+                    Dim Registro As New CreateTablesEBS.Registro(TablasSistemaTickets(Catalogo.Tabla))
                     Registro("VALOR") = Valor
                     Alta.Insert(Registro, RutaTickets, "", "")
                 Next
@@ -85,7 +85,7 @@ Module ObjetosPublicos
     ''' </summary>
     Public Function InsertarTicket(ByVal Fecha As Date, ByVal Usuario As String, ByVal Solicitante As String, ByVal Departamento As String, ByVal Descripcion As String, ByVal Prioridad As String, ByVal Estatus As String) As Integer
         Dim Ultimo As Object = Ac.Access_QueryExe(Ac.Access_Conexion(RutaTickets), "SELECT MAX(NumTicket) FROM TICKET_SOPORTE").Rows(0)(0)
-        Dim Registro As New CreateTablesEBS.Registro(TablasSistemaTieckets("TICKET_SOPORTE"))
+        Dim Registro As New CreateTablesEBS.Registro(TablasSistemaTickets("TICKET_SOPORTE"))
         Registro("NumTicket") = If(IsDBNull(Ultimo), 1, CInt(Ultimo) + 1)
         Registro("Fecha") = Fecha
         Registro("Usuario") = Usuario
