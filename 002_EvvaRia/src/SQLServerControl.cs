@@ -695,9 +695,8 @@ namespace EvvaRia
 
         public SqlParameter ConvertStringParameterEbsToSQLParameter(string ParameterStr,int ParSize=0)
         {
-            string PS = ParameterStr;
             SqlDbType sqlTipo;
-            string[] NombreParToValue = PS.Split(new string[] { "=" }, StringSplitOptions.RemoveEmptyEntries);
+            string[] NombreParToValue = ParameterStr.Split(new string[] { "=" }, StringSplitOptions.RemoveEmptyEntries);
             string Nombre = NombreParToValue[0];
             string tipo = NombreParToValue[1];
             switch (tipo.ToUpper())
